@@ -9,7 +9,6 @@ Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Display
 Imports ESRI.ArcGIS.Catalog
 Imports ESRI.ArcGIS.CatalogUI
-Imports ESRI.ArcGIS.ArcMapUI.IMxDocument
 
 
 

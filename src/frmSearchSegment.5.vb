@@ -11,14 +11,6 @@ Imports System.Data.SqlClient
 Partial Public Class frmSearchSegment
     Inherits System.Windows.Forms.Form
 
-    Dim fldRID As String, fldRoute As String, fldFrom_Measure As String, fldTo_Measure As String, _
-        fldLine_Link As String, fldCross_Street As String, fldPair_Clarify As String, fldPair_Spread As String, _
-        fldMeasure As String, fldFull_Name As String, fldArea_Plan_Abbreviation As String
-
-    Dim iRoute As Integer, iFromM As Integer, iToM As Integer, iLine_Link As Integer, _
-        iCross_Street As Integer, iPair_Clarify As Integer, iPair_Spread As Integer, _
-        iFull_Name As Integer, iArea_Plan_Abbreviation As Integer
-
     Private Sub nbxMeasureLength_NullableValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles nbxMeasureLengthFeet.NullableValueChanged
         ' A zero measure length turns both length boxes red. Any other value restores the pale
         ' yellow background.

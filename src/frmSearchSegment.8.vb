@@ -377,7 +377,7 @@ Partial Public Class frmSearchSegment
 
                     'ADJUST SCALE
                     pActiveView = pMapPrevious
-                    pZoomToScale = New ZoomToScale
+                    pZoomToScale = New ScaleZoomer
                     mxDocument = My.ArcMap.Application.Document
                     pZoomToScale.ZoomToScale(mxDocument)
                     pZoomToScale = Nothing
