@@ -247,13 +247,13 @@ Public Class ScaleZoomer
                     pElem = pGraphCont.Next
                 End While
 
-                If Not pScaleText Is Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(pScaleText)
-                If Not pScaleBar Is Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(pScaleBar)
-                If Not pFrame Is Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(pFrame)
-                If Not pSu Is Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(pSu)
-                If Not pGraphCont Is Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(pGraphCont)
+                If Not pScaleText Is Nothing Then Marshal.ReleaseComObject(pScaleText)
+                If Not pScaleBar Is Nothing Then Marshal.ReleaseComObject(pScaleBar)
+                If Not pFrame Is Nothing Then Marshal.ReleaseComObject(pFrame)
+                If Not pSu Is Nothing Then Marshal.ReleaseComObject(pSu)
+                If Not pGraphCont Is Nothing Then Marshal.ReleaseComObject(pGraphCont)
             End If
-            If Not docMap Is Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(docMap)
+            If Not docMap Is Nothing Then Marshal.ReleaseComObject(docMap)
         Catch ex As Exception
             ' Any failure is reported in a message box and not rethrown; a map scale already
             ' written by then stays in place.

@@ -48,7 +48,7 @@ Public Class Sorter
         If pFClass Is Nothing Then Return pFLayerCol
 
         If pFClass.FindField(strField) = -1 Then
-            If Not pFClass Is Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(pFClass)
+            If Not pFClass Is Nothing Then Marshal.ReleaseComObject(pFClass)
             Return pFLayerCol
         End If
         Dim pQFilter As IQueryFilter = New QueryFilter
@@ -87,10 +87,10 @@ Public Class Sorter
         Loop
         pNumEnum = Nothing
 
-        If Not pFClass Is Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(pFClass)
-        If Not pQFilter Is Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(pQFilter)
+        If Not pFClass Is Nothing Then Marshal.ReleaseComObject(pFClass)
+        If Not pQFilter Is Nothing Then Marshal.ReleaseComObject(pQFilter)
         If Not pDS_ECL Is Nothing Then pDS_ECL = Nothing
-        If Not pCursor Is Nothing Then System.Runtime.InteropServices.Marshal.ReleaseComObject(pCursor)
+        If Not pCursor Is Nothing Then Marshal.ReleaseComObject(pCursor)
         Return SortCollection(pFLayerCol)
 
     End Function

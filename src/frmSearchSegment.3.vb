@@ -78,13 +78,11 @@ Partial Public Class frmSearchSegment
             Dim workspaceFactory As IWorkspaceFactory = Nothing
             Dim workspace As IWorkspace2 = Nothing
             If InStr(sOldPath, ".gdb") > 0 Then
-                factoryType = Type.GetTypeFromProgID("esriDataSourcesGDB.FileGDBWorkspaceFactory")
-                workspaceFactory = CType(Activator.CreateInstance(factoryType), IWorkspaceFactory)
+                workspaceFactory = CType(CreateObject("esriDataSourcesGDB.FileGDBWorkspaceFactory"), IWorkspaceFactory)
                 workspace = CType(workspaceFactory.OpenFromFile(sOldPath, 0), IWorkspace2)
                 dtbl = CreateTable(workspace, strSearchRoad, pFields)
             ElseIf InStr(sOldPath, ".mdb") > 0 Then
-                factoryType = Type.GetTypeFromProgID("esriDataSourcesGDB.AccessWorkspaceFactory")
-                workspaceFactory = CType(Activator.CreateInstance(factoryType), IWorkspaceFactory)
+                workspaceFactory = CType(CreateObject("esriDataSourcesGDB.AccessWorkspaceFactory"), IWorkspaceFactory)
                 workspace = CType(workspaceFactory.OpenFromFile(sOldPath, 0), IWorkspace2)
                 dtbl = CreateTable(workspace, strSearchRoad, pFields)
             End If
@@ -115,15 +113,13 @@ Partial Public Class frmSearchSegment
             Dim pFields As IFields = CreateFieldsCollectionForTable()
             Dim dtbl As ITable = Nothing
             If InStr(sOldPath, ".gdb") > 0 Then
-                Dim factoryType As Type = Type.GetTypeFromProgID("esriDataSourcesGDB.FileGDBWorkspaceFactory")
-                Dim workspaceFactory As IWorkspaceFactory = CType(Activator.CreateInstance(factoryType), IWorkspaceFactory)
+                Dim workspaceFactory As IWorkspaceFactory = CType(CreateObject("esriDataSourcesGDB.FileGDBWorkspaceFactory"), IWorkspaceFactory)
                 Dim workspace As IWorkspace2 = CType(workspaceFactory.OpenFromFile(sOldPath, 0), IWorkspace2)
                 dtbl = CreateTable(workspace, strSearchRoad, pFields)
                 MakeRouteEventLayer()
                 lIndex = GetIndexNumberFromLayerName(pMxDoc, "Search Segment")
             ElseIf InStr(sOldPath, ".mdb") > 0 Then
-                Dim factoryType As Type = Type.GetTypeFromProgID("esriDataSourcesGDB.AccessWorkspaceFactory")
-                Dim workspaceFactory As IWorkspaceFactory = CType(Activator.CreateInstance(factoryType), IWorkspaceFactory)
+                Dim workspaceFactory As IWorkspaceFactory = CType(CreateObject("esriDataSourcesGDB.AccessWorkspaceFactory"), IWorkspaceFactory)
                 Dim workspace As IWorkspace2 = CType(workspaceFactory.OpenFromFile(sOldPath, 0), IWorkspace2)
                 dtbl = CreateTable(workspace, strSearchRoad, pFields)
                 MakeRouteEventLayer()
