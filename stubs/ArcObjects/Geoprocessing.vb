@@ -264,7 +264,7 @@ Namespace ESRI.ArcGIS.Geoprocessing
             End If
             Dim fromM As Double = CDbl(sourceRow(m_FromField))
             Dim toM As Double = CDbl(sourceRow(m_ToField))
-            Dim line As LineString = ExtractByMeasure(CType(NtsShape.Unwrap(route.Shape), LineString), Math.Min(fromM, toM), Math.Max(fromM, toM))
+            Dim line As NetTopologySuite.Geometries.Geometry = ExtractByMeasure(NtsShape.Unwrap(route.Shape), Math.Min(fromM, toM), Math.Max(fromM, toM))
             If line Is Nothing Then
                 locError = "ZERO LENGTH EXTENT"
                 Return DBNull.Value
@@ -272,27 +272,35 @@ Namespace ESRI.ArcGIS.Geoprocessing
             Return NtsShape.Wrap(line)
         End Function
 
-        ''' <summary>The part of the route between two measures, or Nothing when it has no length.</summary>
-        Friend Shared Function ExtractByMeasure(ByVal route As LineString, ByVal low As Double, ByVal high As Double) As LineString
-            Dim sequence As CoordinateSequence = route.CoordinateSequence
-            Dim points As New List(Of Coordinate)
-            For i As Integer = 0 To sequence.Count - 2
-                Dim m0 As Double = sequence.GetM(i)
-                Dim m1 As Double = sequence.GetM(i + 1)
-                If m0 = m1 Then Continue For
-                Dim enter As Double = Math.Max(low, Math.Min(m0, m1))
-                Dim leave As Double = Math.Min(high, Math.Max(m0, m1))
-                If leave <= enter Then Continue For
-                Dim ends As Double() = If(m0 < m1, {enter, leave}, {leave, enter})
-                For Each m As Double In ends
-                    Dim t As Double = (m - m0) / (m1 - m0)
-                    Dim c As New Coordinate(sequence.GetX(i) + t * (sequence.GetX(i + 1) - sequence.GetX(i)),
-                                            sequence.GetY(i) + t * (sequence.GetY(i + 1) - sequence.GetY(i)))
-                    If points.Count = 0 OrElse Not points(points.Count - 1).Equals2D(c) Then points.Add(c)
+        ''' <summary>
+        ''' The parts of the route between two measures, one line a part that has length there, or
+        ''' Nothing when none has (both measures in a gap between parts, or off the route).
+        ''' </summary>
+        Friend Shared Function ExtractByMeasure(ByVal route As NetTopologySuite.Geometries.Geometry, ByVal low As Double, ByVal high As Double) As NetTopologySuite.Geometries.Geometry
+            Dim pieces As New List(Of LineString)
+            For part As Integer = 0 To route.NumGeometries - 1
+                Dim sequence As CoordinateSequence = CType(route.GetGeometryN(part), LineString).CoordinateSequence
+                Dim points As New List(Of Coordinate)
+                For i As Integer = 0 To sequence.Count - 2
+                    Dim m0 As Double = sequence.GetM(i)
+                    Dim m1 As Double = sequence.GetM(i + 1)
+                    If m0 = m1 Then Continue For
+                    Dim enter As Double = Math.Max(low, Math.Min(m0, m1))
+                    Dim leave As Double = Math.Min(high, Math.Max(m0, m1))
+                    If leave <= enter Then Continue For
+                    Dim ends As Double() = If(m0 < m1, {enter, leave}, {leave, enter})
+                    For Each m As Double In ends
+                        Dim t As Double = (m - m0) / (m1 - m0)
+                        Dim c As New Coordinate(sequence.GetX(i) + t * (sequence.GetX(i + 1) - sequence.GetX(i)),
+                                                sequence.GetY(i) + t * (sequence.GetY(i + 1) - sequence.GetY(i)))
+                        If points.Count = 0 OrElse Not points(points.Count - 1).Equals2D(c) Then points.Add(c)
+                    Next
                 Next
+                If points.Count >= 2 Then pieces.Add(route.Factory.CreateLineString(points.ToArray()))
             Next
-            If points.Count < 2 Then Return Nothing
-            Return route.Factory.CreateLineString(points.ToArray())
+            If pieces.Count = 0 Then Return Nothing
+            If pieces.Count = 1 Then Return pieces(0)
+            Return route.Factory.CreateMultiLineString(pieces.ToArray())
         End Function
     End Class
 

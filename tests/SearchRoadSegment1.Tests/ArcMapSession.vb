@@ -1,7 +1,9 @@
 Imports System.IO
+Imports System.Reflection
 Imports System.Windows.Forms
 Imports ArcMap
 Imports ESRI.ArcGIS.Desktop.AddIns
+Imports ESRI.ArcGIS.Geodatabase
 
 ''' <summary>Starts the ArcMap stand-in as its program does, on the sample layers and a new workspace.</summary>
 Friend Module ArcMapSession
@@ -9,10 +11,15 @@ Friend Module ArcMapSession
     Public ReadOnly Folder As String = AppDomain.CurrentDomain.BaseDirectory
 
     Public Function Start(Optional ByVal layoutView As Boolean = False) As MxApplication
-        CloseWindows()
-        Environment.SetEnvironmentVariable("ARCMAP_LAYERS", Path.Combine(Folder, "Layers"))
         Dim workspace As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"), "Default.gdb")
         Directory.CreateDirectory(workspace)
+        Return Restart(workspace, layoutView)
+    End Function
+
+    ''' <summary>A new ArcMap on the given workspace.</summary>
+    Public Function Restart(ByVal workspace As String, Optional ByVal layoutView As Boolean = False) As MxApplication
+        CloseWindows()
+        Environment.SetEnvironmentVariable("ARCMAP_LAYERS", Path.Combine(Folder, "Layers"))
         Environment.SetEnvironmentVariable("ARCMAP_WORKSPACE", workspace)
         Dim app As New MxApplication(layoutView)
         AddInHost.Application = app
@@ -31,6 +38,33 @@ Friend Module ArcMapSession
     Public Function OpenSearchWindow() As frmSearchSegment
         CreateButton().Click()
         Return SearchWindows().Single()
+    End Function
+
+    ''' <summary>The one row of the Search_Segment table in the workspace.</summary>
+    Public Function StoredSegment() As IRow
+        Dim table As ITable = New Workspace(Environment.GetEnvironmentVariable("ARCMAP_WORKSPACE")).OpenTable("Search_Segment")
+        Return table.Search(Nothing, False).NextRow()
+    End Function
+
+    Public Function Stored(ByVal row As IRow, ByVal field As String) As Object
+        Return row.Value(row.Fields.FindField(field))
+    End Function
+
+    ''' <summary>Runs the action, closing each message box it shows; returns their texts.</summary>
+    Public Function ClosingMessageBoxes(ByVal action As Action) As List(Of String)
+        Dim texts As New List(Of String)
+        Using timer As New Timer With {.Interval = 50}
+            AddHandler timer.Tick,
+                Sub(sender, e)
+                    For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
+                        texts.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))
+                        box.Close()
+                    Next
+                End Sub
+            timer.Start()
+            action()
+        End Using
+        Return texts
     End Function
 
     Public Sub CloseWindows()
