@@ -606,10 +606,13 @@ Public Class MyDateTimePicker
             If MaskOrig <> Mask Then
                 Mask = MaskOrig
             End If
-            ' Collapses tokens to one letter. Only a run of two or more letters followed by
-            ' another character is collapsed, and the character after it is consumed as well, so a
-            ' separator can vanish from m_uePM. m_ueFPM, with all non-letters removed, is what the
-            ' parsing uses.
+            ' As in UpdateMask, dd becomes d and yy, yyy or yyyy become y before tokens are
+            ' collapsed to one letter, so that "MM/dd/yyyy" keeps a separator. Only a run of two
+            ' or more letters followed by another character is collapsed, and the character after
+            ' it is consumed as well. m_ueFPM, with all non-letters removed, is what the parsing
+            ' uses.
+            Mask = Regex.Replace(Mask, "\bdd\b", "d", RegexOptions.IgnoreCase)
+            Mask = Regex.Replace(Mask, "\byyyy\b|\byyy\b|\byy\b", "y", RegexOptions.IgnoreCase)
             m_uePM = Regex.Replace(Mask.ToLower, "\w+(?=\w)(.).", "$1")
             m_ueFPM = Regex.Replace(m_uePM, "\W", "")
             ' The separator is the first character that is not m, d or y. Chars(0) throws if the
@@ -3202,15 +3205,6 @@ Public Class MyDateTimePicker
             End If
             MyBase.OnMouseClick(e)
         End Sub
-
-#End Region
-
-#Region "Win32Api"
-
-        ''' <summary>
-        ''' Auto picks the ANSI or Unicode entry point to suit the platform.
-        ''' </summary>
-        Private Declare Auto Function MapVirtualKey Lib "user32.dll" (ByVal uCode As Integer, ByVal nMapType As Integer) As Integer
 
 #End Region
 

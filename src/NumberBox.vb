@@ -1126,6 +1126,21 @@ Partial Public Class NumberBox
         MyBase.OnKeyPress(e)
     End Sub
 
+    Protected Overrides Sub WndProc(ByRef m As Message)
+        ' Text pastes never reach the base text box. Accepted text goes through
+        ' PasteClipboardText, and refused text plays the invalid-input sound. Other clipboard
+        ' formats fall through to the base.
+        If m.Msg = WM_PASTE AndAlso Clipboard.ContainsText Then
+            If ValidatePastedText() Then
+                PasteClipboardText()
+            Else
+                PlayInvalidInputSound()
+            End If
+        Else
+            MyBase.WndProc(m)
+        End If
+    End Sub
+
     Protected Overrides Sub OnTextChanged(ByVal e As EventArgs)
         ' Snapshots, so that the parsing branch raises change events only when something really
         ' changed.

@@ -69,7 +69,6 @@ Friend Module ArcMapSession
 
     Public Sub CloseWindows()
         For Each form As Form In Application.OpenForms.Cast(Of Form)().ToList()
-            form.Close()
             form.Dispose()
         Next
     End Sub

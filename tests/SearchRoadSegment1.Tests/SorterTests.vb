@@ -1,0 +1,68 @@
+Imports System.IO
+Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.Catalog
+Imports ESRI.ArcGIS.Geodatabase
+Imports Microsoft.VisualBasic
+Imports Xunit
+
+Public Class SorterTests
+
+    ''' <summary>A sample layer opened from its layer file, as the search window opens it.</summary>
+    Friend Shared Function SampleLayer(ByVal name As String) As IFeatureLayer
+        Environment.SetEnvironmentVariable("ARCMAP_LAYERS", Path.Combine(ArcMapSession.Folder, "Layers"))
+        Dim file As IGxFile = New GxLayer With {.Path = name & ".lyr"}
+        Return CType(CType(file, IGxLayer).Layer, IFeatureLayer)
+    End Function
+
+    <Fact>
+    Public Sub GetFieldUniqueSortRightJustifiesAndSortsTheDistinctValues()
+        Dim sorter As New Sorter
+        Dim routes As Collection = sorter.GetFieldUniqueSort(SampleLayer("Search Routes"), "ROUTE_NAME", 16)
+        Assert.Equal({"    MAIN ST NRTH", "   MAIN ST CNTRL", "  10TH AVE PVERD", "  CANYON RD MTNS"}, routes.Cast(Of String)())
+        ' A value of one space is kept as it is.
+        Dim clarifiers As Collection = sorter.GetFieldUniqueSort(SampleLayer("Search Limit 1 Pair Names"), "PAIR_CLARIFY", 3)
+        Assert.Equal({" ", "  N", "  S"}, clarifiers.Cast(Of String)())
+        Assert.Equal(0, sorter.GetFieldUniqueSort(SampleLayer("Search Routes"), "NO_SUCH_FIELD", 3).Count)
+    End Sub
+
+    <Fact>
+    Public Sub SortCollectionReturnsASortedCopy()
+        Dim unsorted As New Collection From {"pear", "apple", "fig", "banana", "cherry"}
+        Dim sorted As Collection = New Sorter().SortCollection(unsorted)
+        Assert.Equal({"apple", "banana", "cherry", "fig", "pear"}, sorted.Cast(Of String)())
+        Assert.Equal("pear", unsorted(1))
+    End Sub
+
+    <Fact>
+    Public Sub QuickSortOrdersTheRange()
+        Dim numbers As Object = New Integer() {5, 3, 9, 1, 7, 3}
+        Call New Sorter().QuickSort(numbers, 0, 5)
+        Assert.Equal({1, 3, 3, 5, 7, 9}, CType(numbers, Integer()))
+    End Sub
+
+End Class
+
+Public Class DataStatisticsClassECLTests
+
+    Private Shared Function UniqueValues(ByVal where As String, ByRef count As Integer) As List(Of Object)
+        Dim statistics As IDataStatisticsECL = New DataStatisticsClassECL With {.Field = "CROSS_STREET"}
+        statistics.Cursor = CType(SorterTests.SampleLayer("Search Limit 1 Pair Names").Search(New QueryFilter With {.WhereClause = where}, False), ICursor)
+        Dim values As IEnumerator = statistics.UniqueValues
+        Dim result As New List(Of Object)
+        Do While values.MoveNext()
+            result.Add(values.Current)
+        Loop
+        count = statistics.UniqueValueCount
+        Return result
+    End Function
+
+    <Fact>
+    Public Sub TheDistinctValuesOfTheFieldComeSortedWithTheirCount()
+        Dim count As Integer
+        Assert.Equal({"ASH ST", "BUCK BLVD", "CEDAR ST", "ELM ST", "OLIVE LAKE BLVD", "PALM DR"}, UniqueValues("ROUTE_NAME = '10TH AVE PVERD'", count))
+        Assert.Equal(6, count)
+        Assert.Empty(UniqueValues("ROUTE_NAME = 'NO SUCH ROUTE'", count))
+        Assert.Equal(0, count)
+    End Sub
+
+End Class
