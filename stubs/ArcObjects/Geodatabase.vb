@@ -373,11 +373,9 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
 
+        ''' <summary>Case-insensitive; -1 when no field has the name.</summary>
         Public Function FindField(ByVal name As String) As Integer Implements ITable.FindField, IFeatureClass.FindField
-            For i As Integer = 0 To Data.Columns.Count - 1
-                If String.Equals(Data.Columns(i).ColumnName, name, StringComparison.OrdinalIgnoreCase) Then Return i
-            Next
-            Return -1
+            Return Data.Columns.IndexOf(name)
         End Function
 
         Public ReadOnly Property Workspace As IWorkspace Implements IDataset.Workspace
