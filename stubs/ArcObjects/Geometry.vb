@@ -117,13 +117,9 @@ Namespace ESRI.ArcGIS.Geometry
             Return New Polyline(geometry)
         End Function
 
+        ''' <summary>The NetTopologySuite geometry of a line or polygon.</summary>
         Public Shared Function Unwrap(ByVal shape As IGeometry) As NtsGeometry
-            If TypeOf shape Is NtsShape Then Return CType(shape, NtsShape).Geometry
-            If TypeOf shape Is IPoint Then
-                Dim p As IPoint = CType(shape, IPoint)
-                Return New GeometryFactory().CreatePoint(New Coordinate(p.X, p.Y))
-            End If
-            Return Nothing
+            Return CType(shape, NtsShape).Geometry
         End Function
     End Class
 
