@@ -10,28 +10,37 @@ Imports ESRI.ArcGIS.Desktop.AddIns
 
 Public Module Program
 
+    Public ReadOnly Folder As String = AppDomain.CurrentDomain.BaseDirectory
+
     <STAThread>
     Public Sub Main()
-        Dim folder As String = AppDomain.CurrentDomain.BaseDirectory
+        Dim app As MxApplication = StartApplication()
+        Dim config As AddInConfig = AddInConfig.Load(Path.Combine(Folder, "Config.esriaddinx"))
+        Console.WriteLine("ArcMap: " & Environment.GetEnvironmentVariable("ARCMAP_VIEW") & " view; layers from " & Environment.GetEnvironmentVariable("ARCMAP_LAYERS") &
+                          "; workspace " & Environment.GetEnvironmentVariable("ARCMAP_WORKSPACE") & "; add-in " & config.Library)
+        Application.EnableVisualStyles()
+        Application.Run(New ArcMapWindow(config.CreateButton(Folder), config.Caption))
+    End Sub
+
+    ''' <summary>
+    ''' Fills in the settings left unset, builds the application and its document from them, prints
+    ''' the map view on each refresh and hands the application to the add-ins.
+    ''' </summary>
+    Public Function StartApplication() As MxApplication
         If String.IsNullOrEmpty(Environment.GetEnvironmentVariable("ARCMAP_LAYERS")) Then
-            Environment.SetEnvironmentVariable("ARCMAP_LAYERS", Path.Combine(folder, "Layers"))
+            Environment.SetEnvironmentVariable("ARCMAP_LAYERS", Path.Combine(Folder, "Layers"))
         End If
         If String.IsNullOrEmpty(Environment.GetEnvironmentVariable("ARCMAP_WORKSPACE")) Then
             Environment.SetEnvironmentVariable("ARCMAP_WORKSPACE", Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "Default.gdb"))
         End If
+        If String.IsNullOrEmpty(Environment.GetEnvironmentVariable("ARCMAP_VIEW")) Then Environment.SetEnvironmentVariable("ARCMAP_VIEW", "data")
         Directory.CreateDirectory(Environment.GetEnvironmentVariable("ARCMAP_WORKSPACE"))
-        Dim layoutView As Boolean = String.Equals(Environment.GetEnvironmentVariable("ARCMAP_VIEW"), "layout", StringComparison.OrdinalIgnoreCase)
 
-        Dim app As New MxApplication(layoutView)
+        Dim app As New MxApplication(String.Equals(Environment.GetEnvironmentVariable("ARCMAP_VIEW"), "layout", StringComparison.OrdinalIgnoreCase))
         AddHandler app.MxDocument.Map.Refreshed, Sub(sender, e) Console.WriteLine(app.MxDocument.DescribeView())
         AddInHost.Application = app
-
-        Dim config As AddInConfig = AddInConfig.Load(Path.Combine(folder, "Config.esriaddinx"))
-        Console.WriteLine("ArcMap: " & If(layoutView, "layout", "data") & " view; layers from " & Environment.GetEnvironmentVariable("ARCMAP_LAYERS") &
-                          "; workspace " & Environment.GetEnvironmentVariable("ARCMAP_WORKSPACE") & "; add-in " & config.Library)
-        Application.EnableVisualStyles()
-        Application.Run(New ArcMapWindow(config.CreateButton(folder), config.Caption))
-    End Sub
+        Return app
+    End Function
 
 End Module
 

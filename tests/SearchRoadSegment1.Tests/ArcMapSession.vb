@@ -8,22 +8,19 @@ Imports ESRI.ArcGIS.Geodatabase
 ''' <summary>Starts the ArcMap stand-in as its program does, on the sample layers and a new workspace.</summary>
 Friend Module ArcMapSession
 
-    Public ReadOnly Folder As String = AppDomain.CurrentDomain.BaseDirectory
+    Public ReadOnly Folder As String = Program.Folder
 
-    Public Function Start(Optional ByVal layoutView As Boolean = False) As MxApplication
-        Dim workspace As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"), "Default.gdb")
-        Directory.CreateDirectory(workspace)
-        Return Restart(workspace, layoutView)
+    Public Function Start() As MxApplication
+        Return Restart(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"), "Default.gdb"))
     End Function
 
-    ''' <summary>A new ArcMap on the given workspace.</summary>
-    Public Function Restart(ByVal workspace As String, Optional ByVal layoutView As Boolean = False) As MxApplication
+    ''' <summary>A new ArcMap in data view on the given workspace and the sample layers.</summary>
+    Public Function Restart(ByVal workspace As String) As MxApplication
         CloseWindows()
-        Environment.SetEnvironmentVariable("ARCMAP_LAYERS", Path.Combine(Folder, "Layers"))
+        Environment.SetEnvironmentVariable("ARCMAP_LAYERS", Nothing)
+        Environment.SetEnvironmentVariable("ARCMAP_VIEW", Nothing)
         Environment.SetEnvironmentVariable("ARCMAP_WORKSPACE", workspace)
-        Dim app As New MxApplication(layoutView)
-        AddInHost.Application = app
-        Return app
+        Return Program.StartApplication()
     End Function
 
     Public Function CreateButton() As ESRI.ArcGIS.Desktop.AddIns.Button
