@@ -1316,7 +1316,7 @@ Partial Public Class NumberBox
             If e.Cancel Then OnBlankRejected(EventArgs.Empty)
         End If
 
-        If Not e.Cancel AndAlso Me.TextLength = 0 AndAlso Me.BlankMode = BlankModes.ConvertToZeroOrNearestRangeEnd Then
+        If Not e.Cancel AndAlso _nullableValue Is Nothing AndAlso Me.BlankMode = BlankModes.ConvertToZeroOrNearestRangeEnd Then
             ' Set before the store so that the redisplay in OnValidated raises the change events.
             ' Value catches up in OnTextChanged.
             nullableValueSet = True

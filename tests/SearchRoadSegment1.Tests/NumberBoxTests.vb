@@ -100,6 +100,17 @@ Public Class NumberBoxTests
     End Sub
 
     <Fact>
+    Public Sub ALoneSeparatorIsConvertedAsABlankWhenLeft()
+        Dim box As New NumberBox With {.FormatProvider = New CultureInfo("en-US").NumberFormat, .BlankMode = NumberBox.BlankModes.ConvertToZeroOrNearestRangeEnd}
+        Using form As TestForm = Focused(box)
+            box.SelectAll()
+            Keyboard.Type(box, ".")
+            form.LeaveControl()
+            Assert.Equal(0D, box.NullableValue)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AnEntryOutOfRangeIsRejectedOrConvertedByTheInputMode()
         Dim rejecting As New NumberBox With {.Maximum = 10D, .InputOutOfRangeMode = NumberBox.OutOfRangeModes.Reject}
         Using form As TestForm = Focused(rejecting)
