@@ -1589,6 +1589,9 @@ Public Class MyDateTimePicker
             ' Rewrites the text from the picker value with month and day widened to two digits.
             ' "M/d/yyyy" shows "04/05/2024", which matches the positions ReturnPartNos expects.
             If Not DateEmpty() Then
+                ' The Value assignments above cleared the mask, so it is applied again here.
+                ' It goes before the text, because setting a mask may drop the text it finds.
+                Mask = RegionMask()
                 Text = m_DTP.Value.ToString(Regex.Replace(Regex.Replace(UseMask, "M+", "MM"), "d+", "dd"))
             End If
             ' Only an uncorrected entry becomes the Escape target. After a correction, Escape
@@ -1596,8 +1599,6 @@ Public Class MyDateTimePicker
             If Not Corrected Then
                 m_sEnterDate = Text
             End If
-            ' The Value assignments above cleared the mask, so it is applied again here.
-            Mask = RegionMask()
             ' Posted through BeginInvoke, so the selection is set after the current key message
             ' has been processed.
             BeginInvoke(New InvokeDelegate(AddressOf DelegateMethod))

@@ -39,6 +39,20 @@ Public Class MyDateTimePickerTests
     End Sub
 
     <Fact>
+    Public Sub ADateCommittedWithEnterStaysInTheBoxAndTheValue()
+        Dim picker As New MyDateTimePicker
+        Using form As New TestForm(picker)
+            Dim box As MaskedTextBox = MaskedBox(picker)
+            Keyboard.Type(box, "04052024")
+            Keyboard.Press(box, Keys.Return)
+            Assert.Equal("04/05/2024", box.Text)
+            form.LeaveControl()
+            Assert.Equal(New Date(2024, 4, 5), picker.Value)
+            Assert.Equal(picker.Text, box.Text)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TwoDigitYearsFallInTheCenturyOfTheHighestTwoDigitYear()
         Assert.Equal(2030, Typed(New MyDateTimePicker, "040530").Year)
         Assert.Equal(1931, Typed(New MyDateTimePicker, "040531").Year)
