@@ -69,7 +69,7 @@ Public Class Sorter
         ' detected here.
         Do Until IsNothing(pNum)
             ' A value equal to a single space is added as is, without padding.
-            If pNum = " " Then
+            If CType(pNum, String) = " " Then
                 pFLayerCol.Add(CType(pNum, String))
                 pNumEnum.MoveNext()
                 pNum = pNumEnum.Current

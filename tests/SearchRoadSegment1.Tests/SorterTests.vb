@@ -22,6 +22,9 @@ Public Class SorterTests
         ' A value of one space is kept as it is.
         Dim clarifiers As Collection = sorter.GetFieldUniqueSort(SampleLayer("Search Limit 1 Pair Names"), "PAIR_CLARIFY", 3)
         Assert.Equal({" ", "  N", "  S"}, clarifiers.Cast(Of String)())
+        ' A number field's values are padded as text.
+        Dim measures As Collection = sorter.GetFieldUniqueSort(SampleLayer("Search Routes"), "TO_MEASURE", 10)
+        Assert.Equal({"     10000", "     12000", "     15000", "47356.8151"}, measures.Cast(Of String)())
         Assert.Equal(0, sorter.GetFieldUniqueSort(SampleLayer("Search Routes"), "NO_SUCH_FIELD", 3).Count)
     End Sub
 
