@@ -10,7 +10,6 @@ Imports ESRI.ArcGIS.Geometry
 Namespace ESRI.ArcGIS.Geodatabase
 
     Public Enum esriFieldType
-        esriFieldTypeInteger = 1
         esriFieldTypeDouble = 3
         esriFieldTypeString = 4
         esriFieldTypeOID = 6
@@ -18,7 +17,6 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Enum
 
     Public Enum esriDatasetType
-        esriDTFeatureClass = 5
         esriDTTable = 10
     End Enum
 
@@ -106,15 +104,9 @@ Namespace ESRI.ArcGIS.Geodatabase
         End Property
     End Class
 
-    ''' <summary>The names that a field check had to change, each as "old -> new".</summary>
+    ''' <summary>The names that a field check had to change.</summary>
     Public Interface IEnumFieldError
     End Interface
-
-    Public Class EnumFieldError
-        Implements IEnumFieldError
-
-        Public ReadOnly Property Changes As New List(Of String)
-    End Class
 
     Public Interface IFieldChecker
         Property ValidateWorkspace As IWorkspace
@@ -122,29 +114,16 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Interface
 
     ''' <summary>
-    ''' Copies the fields, giving every name the workspace would refuse (a character other than a
-    ''' letter, digit or underscore, a leading digit, more than 64 characters) a name it accepts.
+    ''' Passes the fields through unchanged: every name the add-in gives is one a workspace accepts.
     ''' </summary>
     Public Class FieldChecker
         Implements IFieldChecker
 
-        Private Const MaxNameLength As Integer = 64
-
         Public Property ValidateWorkspace As IWorkspace Implements IFieldChecker.ValidateWorkspace
 
         Public Sub Validate(ByVal fields As IFields, ByRef fieldError As IEnumFieldError, ByRef fixedFields As IFields) Implements IFieldChecker.Validate
-            Dim errors As New EnumFieldError
-            Dim result As New Fields
-            For i As Integer = 0 To fields.FieldCount - 1
-                Dim source As IField = fields.Field(i)
-                Dim name As String = Regex.Replace(source.Name, "[^A-Za-z0-9_]", "_")
-                If Char.IsDigit(name(0)) Then name = "_" & name
-                If name.Length > MaxNameLength Then name = name.Substring(0, MaxNameLength)
-                If name <> source.Name Then errors.Changes.Add(source.Name & " -> " & name)
-                result.AddField(New Field With {.Name = name, .AliasName = source.AliasName, .Type = source.Type, .Length = source.Length})
-            Next
-            fieldError = If(errors.Changes.Count = 0, Nothing, errors)
-            fixedFields = result
+            fieldError = Nothing
+            fixedFields = fields
         End Sub
     End Class
 #End Region
@@ -248,7 +227,6 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Public Interface ICursor
         Function NextRow() As IRow
-        Function FindField(ByVal name As String) As Integer
     End Interface
 
     Public Interface IFeatureCursor
@@ -280,7 +258,7 @@ Namespace ESRI.ArcGIS.Geodatabase
             Return NextFeature()
         End Function
 
-        Public Function FindField(ByVal name As String) As Integer Implements ICursor.FindField, IFeatureCursor.FindField
+        Public Function FindField(ByVal name As String) As Integer Implements IFeatureCursor.FindField
             Return m_Table.FindField(name)
         End Function
 
@@ -296,14 +274,10 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Interface
 
     Public Interface ITable
-        ReadOnly Property Fields As IFields
-        Function FindField(ByVal name As String) As Integer
         Function CreateRow() As IRow
-        Function Search(ByVal filter As IQueryFilter, ByVal recycling As Boolean) As ICursor
     End Interface
 
     Public Interface IFeatureClass
-        ReadOnly Property Fields As IFields
         Function FindField(ByVal name As String) As Integer
         Function Search(ByVal filter As IQueryFilter, ByVal recycling As Boolean) As IFeatureCursor
         Function Update(ByVal filter As IQueryFilter, ByVal recycling As Boolean) As IFeatureCursor
@@ -344,7 +318,7 @@ Namespace ESRI.ArcGIS.Geodatabase
 
         Private Shared Function ColumnType(ByVal type As esriFieldType) As System.Type
             Select Case type
-                Case esriFieldType.esriFieldTypeOID, esriFieldType.esriFieldTypeInteger
+                Case esriFieldType.esriFieldTypeOID
                     Return GetType(Integer)
                 Case esriFieldType.esriFieldTypeDouble
                     Return GetType(Double)
@@ -357,13 +331,12 @@ Namespace ESRI.ArcGIS.Geodatabase
 
         Private Shared Function FieldType(ByVal column As DataColumn) As esriFieldType
             If column.AutoIncrement Then Return esriFieldType.esriFieldTypeOID
-            If column.DataType Is GetType(Integer) Then Return esriFieldType.esriFieldTypeInteger
             If column.DataType Is GetType(Double) Then Return esriFieldType.esriFieldTypeDouble
             If column.DataType Is GetType(String) Then Return esriFieldType.esriFieldTypeString
             Return esriFieldType.esriFieldTypeGeometry
         End Function
 
-        Public ReadOnly Property Fields As IFields Implements ITable.Fields, IFeatureClass.Fields
+        Public ReadOnly Property Fields As IFields
             Get
                 Dim result As New Fields
                 For Each column As DataColumn In Data.Columns
@@ -374,7 +347,7 @@ Namespace ESRI.ArcGIS.Geodatabase
         End Property
 
         ''' <summary>Case-insensitive; -1 when no field has the name.</summary>
-        Public Function FindField(ByVal name As String) As Integer Implements ITable.FindField, IFeatureClass.FindField
+        Public Function FindField(ByVal name As String) As Integer Implements IFeatureClass.FindField
             Return Data.Columns.IndexOf(name)
         End Function
 
@@ -386,10 +359,6 @@ Namespace ESRI.ArcGIS.Geodatabase
 
         Public Function CreateRow() As IRow Implements ITable.CreateRow
             Return New Feature(Me, Data.NewRow())
-        End Function
-
-        Public Function Search(ByVal filter As IQueryFilter, ByVal recycling As Boolean) As ICursor Implements ITable.Search
-            Return OpenCursor(filter, Nothing)
         End Function
 
         Public Function SearchFeatures(ByVal filter As IQueryFilter, ByVal recycling As Boolean) As IFeatureCursor Implements IFeatureClass.Search

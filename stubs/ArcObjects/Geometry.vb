@@ -31,10 +31,6 @@ Namespace ESRI.ArcGIS.Geometry
         ReadOnly Property ToPoint As IPoint
     End Interface
 
-    Public Interface IPolyline
-        Inherits ICurve
-    End Interface
-
     Public Interface IArea
         ReadOnly Property Centroid As IPoint
     End Interface
@@ -125,7 +121,7 @@ Namespace ESRI.ArcGIS.Geometry
 
     Public Class Polyline
         Inherits NtsShape
-        Implements IPolyline
+        Implements ICurve
 
         Public Sub New(ByVal geometry As NtsGeometry)
             MyBase.New(geometry)

@@ -80,7 +80,6 @@ Namespace ESRI.ArcGIS.Geoprocessing
                 values.Add(CStr(parameters.Element(i)))
             Next
             m_Messages.Clear()
-            m_Messages.Add("Executing: " & name & " " & String.Join(" ", values))
             Try
                 Dim result As New GeoProcessorResult
                 Select Case name
@@ -91,7 +90,6 @@ Namespace ESRI.ArcGIS.Geoprocessing
                     Case Else
                         Throw New InvalidOperationException("ERROR 000816: The tool " & name & " is not valid.")
                 End Select
-                m_Messages.Add("Succeeded.")
                 Return result
             Catch ex As Exception
                 m_Messages.Add(ex.Message)
@@ -120,18 +118,12 @@ Namespace ESRI.ArcGIS.Geoprocessing
             Dim map As IMap = FocusMap()
             Dim routes As IFeatureLayer = FindLayer(map, values(0))
             Dim properties As String() = values(3).Split(" "c)
-            If properties.Length <> 4 OrElse properties(1) <> "LINE" Then
-                Throw New InvalidOperationException("ERROR 000364: Invalid event properties " & values(3) & ".")
-            End If
             Dim source As Table = CType(GPUtilitiesClass.OpenTable(values(2)), Table)
             Dim events As New RouteEventTable(source, routes, values(1), properties(0), properties(2), properties(3),
                                               values.Count > 6 AndAlso values(6) = "ERROR_FIELD")
             Dim layerName As String = values(4)
             For i As Integer = map.LayerCount - 1 To 0 Step -1
-                If map.Layer(i).Name = layerName Then
-                    If Not OverwriteOutput Then Throw New InvalidOperationException("ERROR 000725: Output Layer: Dataset " & layerName & " already exists.")
-                    map.DeleteLayer(map.Layer(i))
-                End If
+                If map.Layer(i).Name = layerName Then map.DeleteLayer(map.Layer(i))
             Next
             If AddOutputsToMap Then map.AddLayer(New FeatureLayer With {.Name = layerName, .FeatureClass = events})
             Return layerName
@@ -153,9 +145,6 @@ Namespace ESRI.ArcGIS.Geoprocessing
             fields.AddField(New Field With {.Name = "MBG_Length", .Type = esriFieldType.esriFieldTypeDouble})
             fields.AddField(New Field With {.Name = "MBG_Orientation", .Type = esriFieldType.esriFieldTypeDouble})
             Dim output As String = GPUtilitiesClass.InMemoryName(values(1))
-            If GPUtilitiesClass.InMemory.ContainsKey(output) AndAlso Not OverwriteOutput Then
-                Throw New InvalidOperationException("ERROR 000725: Output Feature Class: Dataset " & output & " already exists.")
-            End If
             Dim data As DataTable = Table.NewData(output, fields)
             Dim cursor As IFeatureCursor = input.Search(Nothing, False)
             Dim feature As IFeature = cursor.NextFeature

@@ -34,7 +34,6 @@ Namespace ESRI.ArcGIS.esriSystem
     End Class
 
     Public Enum esriUnits
-        esriUnknownUnits = 0
         esriFeet = 3
         esriMiles = 5
     End Enum

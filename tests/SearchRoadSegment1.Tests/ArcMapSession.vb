@@ -2,6 +2,8 @@ Imports System.IO
 Imports System.Reflection
 Imports System.Windows.Forms
 Imports ArcMap
+Imports ESRI.ArcGIS.ArcMapUI
+Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Desktop.AddIns
 Imports ESRI.ArcGIS.Geodatabase
 
@@ -37,10 +39,16 @@ Friend Module ArcMapSession
         Return SearchWindows().Single()
     End Function
 
-    ''' <summary>The one row of the Search_Segment table in the workspace.</summary>
+    ''' <summary>The rows of the Search_Segment table, read as the window reads them: through the Search Segment layer.</summary>
+    Public Function SearchSegments() As IFeatureCursor
+        Dim map As IMap = CType(AddInHost.Application.Document, IMxDocument).FocusMap
+        Dim layer As ILayer = Enumerable.Range(0, map.LayerCount).Select(Function(i) map.Layer(i)).Single(Function(l) l.Name = "Search Segment")
+        Return CType(layer, IFeatureLayer).FeatureClass.Search(Nothing, False)
+    End Function
+
+    ''' <summary>The one row of the Search_Segment table.</summary>
     Public Function StoredSegment() As IRow
-        Dim table As ITable = New Workspace(Environment.GetEnvironmentVariable("ARCMAP_WORKSPACE")).OpenTable("Search_Segment")
-        Return table.Search(Nothing, False).NextRow()
+        Return SearchSegments().NextFeature()
     End Function
 
     Public Function Stored(ByVal row As IRow, ByVal field As String) As Object

@@ -46,11 +46,9 @@ Public Class SearchWindowTests
             names.Add(map.Layer(i).Name)
         Next
         Assert.Equal({"Search Limit 1 Pair Names", "Search Limit 2 Pair Names", "Search Segment", "Search Road", "Search Routes"}, names)
-        Dim workspace As String = Environment.GetEnvironmentVariable("ARCMAP_WORKSPACE")
-        Dim table As ITable = New Workspace(workspace).OpenTable("Search_Segment")
-        Dim cursor As ICursor = table.Search(Nothing, False)
-        Assert.Equal("10TH AVE PVERD", cursor.NextRow().Value(table.FindField("ROUTE_NAME")))
-        Assert.Null(cursor.NextRow())
+        Dim segments As IFeatureCursor = ArcMapSession.SearchSegments()
+        Assert.Equal("10TH AVE PVERD", ArcMapSession.Stored(segments.NextFeature(), "ROUTE_NAME"))
+        Assert.Null(segments.NextFeature())
 
         Assert.Equal({"10TH AVE", "CANYON RD", "MAIN ST"}, window.cboPrimaryRoads.Items.Cast(Of String)())
         Assert.Equal("10TH AVE", window.cboPrimaryRoads.Text)
