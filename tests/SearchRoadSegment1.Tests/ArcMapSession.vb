@@ -39,11 +39,15 @@ Friend Module ArcMapSession
         Return SearchWindows().Single()
     End Function
 
+    ''' <summary>The one layer of ArcMap's focus map that has the name.</summary>
+    Public Function FocusMapLayer(ByVal name As String) As ILayer
+        Dim map As IMap = CType(AddInHost.Application.Document, IMxDocument).FocusMap
+        Return Enumerable.Range(0, map.LayerCount).Select(Function(i) map.Layer(i)).Single(Function(l) l.Name = name)
+    End Function
+
     ''' <summary>The rows of the Search_Segment table, read as the window reads them: through the Search Segment layer.</summary>
     Public Function SearchSegments() As IFeatureCursor
-        Dim map As IMap = CType(AddInHost.Application.Document, IMxDocument).FocusMap
-        Dim layer As ILayer = Enumerable.Range(0, map.LayerCount).Select(Function(i) map.Layer(i)).Single(Function(l) l.Name = "Search Segment")
-        Return CType(layer, IFeatureLayer).FeatureClass.Search(Nothing, False)
+        Return CType(FocusMapLayer("Search Segment"), IFeatureLayer).FeatureClass.Search(Nothing, False)
     End Function
 
     ''' <summary>The one row of the Search_Segment table.</summary>

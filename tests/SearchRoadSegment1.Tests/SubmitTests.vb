@@ -93,10 +93,9 @@ Public Class SubmitTests
 
     <Fact>
     Public Sub ARouteThatSearchRoutesLacksGivesInvalidRoute()
-        Dim app As MxApplication = ArcMapSession.Start()
+        ArcMapSession.Start()
         Dim window As frmSearchSegment = ArcMapSession.OpenSearchWindow()
-        Dim map As IMap = app.MxDocument.FocusMap
-        Dim routes As ILayer = Enumerable.Range(0, map.LayerCount).Select(Function(i) map.Layer(i)).Single(Function(l) l.Name = "Search Routes")
+        Dim routes As ILayer = ArcMapSession.FocusMapLayer("Search Routes")
         CType(routes, IFeatureLayerDefinition2).DefinitionExpression = "ROUTE_NAME <> '10TH AVE PVERD'"
         Dim messages As List(Of String) = ArcMapSession.ClosingMessageBoxes(Sub() window.Button1.PerformClick())
         Assert.Equal({"Invalid Route!  Please select a new Route."}, messages)
