@@ -1826,9 +1826,11 @@ Public Class MyDateTimePicker
             If Not InsertKeyMode = InsertKeyMode.Overwrite Then InsertKeyMode = InsertKeyMode.Overwrite
             ' A normal entry shows the picker value zero-padded, keeps the text seen on entry as
             ' the Escape target (or restores it after Escape from the calendar), and applies the
-            ' edit mask.
+            ' edit mask. A date gets the mask before its text, because setting a mask may drop the
+            ' text it finds; an unchanged mask is not set again.
             If Not m_LastEvent = LastEvents.Validating Then
                 If Not DateEmpty() Then
+                    Mask = RegionMask()
                     Text = m_DTP.Value.ToString(Regex.Replace(Regex.Replace(UseMask, "M+", "MM"), "d+", "dd"))
                 End If
                 If m_DTP.m_bCalAbort Then
@@ -1837,7 +1839,7 @@ Public Class MyDateTimePicker
                 Else
                     m_sEnterDate = Text
                 End If
-                Mask = RegionMask()
+                If Mask <> RegionMask() Then Mask = RegionMask()
                 BeginInvoke(New InvokeDelegate(AddressOf DelegateMethod))
             ElseIf Not DateEmpty() Then
                 ' Reached when the last event recorded was Validating. Month and day are repaired

@@ -49,6 +49,10 @@ Public Class MyDateTimePickerTests
             form.LeaveControl()
             Assert.Equal(New Date(2024, 4, 5), picker.Value)
             Assert.Equal(picker.Text, box.Text)
+            box.Focus()
+            Assert.Equal("04/05/2024", box.Text)
+            form.LeaveControl()
+            Assert.Equal(New Date(2024, 4, 5), picker.Value)
         End Using
     End Sub
 
