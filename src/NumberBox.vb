@@ -1312,7 +1312,7 @@ Partial Public Class NumberBox
         If Not e.Cancel Then
             ' Cancelling keeps focus in the box. A blank under Reject is refused here, not while
             ' typing.
-            e.Cancel = Me.TextLength = 0 AndAlso Me.BlankMode = BlankModes.Reject
+            e.Cancel = _nullableValue Is Nothing AndAlso Me.BlankMode = BlankModes.Reject
             If e.Cancel Then OnBlankRejected(EventArgs.Empty)
         End If
 

@@ -100,13 +100,23 @@ Public Class NumberBoxTests
     End Sub
 
     <Fact>
-    Public Sub ALoneSeparatorIsConvertedAsABlankWhenLeft()
+    Public Sub ALoneSeparatorIsRefusedOrConvertedAsABlankWhenLeft()
         Dim box As New NumberBox With {.FormatProvider = New CultureInfo("en-US").NumberFormat, .BlankMode = NumberBox.BlankModes.ConvertToZeroOrNearestRangeEnd}
         Using form As TestForm = Focused(box)
             box.SelectAll()
             Keyboard.Type(box, ".")
             form.LeaveControl()
             Assert.Equal(0D, box.NullableValue)
+        End Using
+        Dim rejecting As New NumberBox With {.FormatProvider = New CultureInfo("en-US").NumberFormat, .BlankMode = NumberBox.BlankModes.Reject}
+        Using form As TestForm = Focused(rejecting)
+            Dim rejected As Boolean = False
+            AddHandler rejecting.BlankRejected, Sub(sender, e) rejected = True
+            rejecting.SelectAll()
+            Keyboard.Type(rejecting, ".")
+            form.LeaveControl()
+            Assert.True(rejecting.Focused)
+            Assert.True(rejected)
         End Using
     End Sub
 
