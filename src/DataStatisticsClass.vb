@@ -91,14 +91,15 @@ Public Class DataStatisticsClassECL
                 ' row.
                 Dim iIndex As Integer = pRow.Fields.FindField(m_Field)
 
+                ' Null values are skipped: the list's comparer cannot order them among the others.
                 While Not pRow Is Nothing
-                    If Not pSortLst.ContainsKey(pRow.Value(iIndex)) Then
+                    If Not IsDBNull(pRow.Value(iIndex)) AndAlso Not pSortLst.ContainsKey(pRow.Value(iIndex)) Then
                         pSortLst.Add(pRow.Value(iIndex), "")
                     End If
                     pRow = m_Cur.NextRow
                 End While
 
-                ' At least one row was read above, so the array has at least one slot.
+                ' The array is empty when every row read above held a null value.
                 Dim lst(pSortLst.Count - 1) As Object
                 pSortLst.Keys.CopyTo(lst, 0)
                 ' The count changes only when UniqueValues is read.

@@ -1,3 +1,4 @@
+Imports System.Data
 Imports System.IO
 Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Catalog
@@ -48,8 +49,12 @@ End Class
 Public Class DataStatisticsClassECLTests
 
     Private Shared Function UniqueValues(ByVal where As String, ByRef count As Integer) As List(Of Object)
-        Dim statistics As IDataStatisticsECL = New DataStatisticsClassECL With {.Field = "CROSS_STREET"}
-        statistics.Cursor = CType(SorterTests.SampleLayer("Search Limit 1 Pair Names").Search(New QueryFilter With {.WhereClause = where}, False), ICursor)
+        Return UniqueValues(CType(SorterTests.SampleLayer("Search Limit 1 Pair Names").Search(New QueryFilter With {.WhereClause = where}, False), ICursor), "CROSS_STREET", count)
+    End Function
+
+    Private Shared Function UniqueValues(ByVal cursor As ICursor, ByVal field As String, ByRef count As Integer) As List(Of Object)
+        Dim statistics As IDataStatisticsECL = New DataStatisticsClassECL With {.Field = field}
+        statistics.Cursor = cursor
         Dim values As IEnumerator = statistics.UniqueValues
         Dim result As New List(Of Object)
         Do While values.MoveNext()
@@ -66,6 +71,15 @@ Public Class DataStatisticsClassECLTests
         Assert.Equal(6, count)
         Assert.Empty(UniqueValues("ROUTE_NAME = 'NO SUCH ROUTE'", count))
         Assert.Equal(0, count)
+        ' Rows whose value is null are left out.
+        Dim speeds As New DataTable
+        speeds.Columns.Add("SPEED", GetType(Double))
+        For Each speed As Object In {35.0, DBNull.Value, 25.0, 35.0}
+            speeds.Rows.Add(speed)
+        Next
+        Dim cursor As ICursor = CType(CType(New Table(speeds, Nothing, Nothing), IFeatureClass).Search(Nothing, False), ICursor)
+        Assert.Equal(New Object() {25.0, 35.0}, UniqueValues(cursor, "SPEED", count))
+        Assert.Equal(2, count)
     End Sub
 
 End Class
