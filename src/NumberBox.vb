@@ -418,14 +418,14 @@ Partial Public Class NumberBox
                 ' value. The field was written directly, so MaximumChanged is not raised.
                 If Me.Text = String.Empty AndAlso Not Me.Focused AndAlso Me.BlankMode <> BlankModes.Accept Then
                     OnBlankConverted(EventArgs.Empty)
-                    _value = value
-                    valueSet = True
+                    _nullableValue = value
+                    nullableValueSet = True
                 ElseIf Me.Text <> String.Empty AndAlso Not Me.Focused Then
                     If _nullableValue IsNot Nothing AndAlso _minimum > _nullableValue Then
                         If PropSetOutOfRangeMode = OutOfRangeModes.ConvertToNearestRangeEnd Then
                             OnOutOfRangeConverted(Me, New OutOfRangeConvertedEventArgs(_value, Minimum, _minimum, _maximum))
-                            _value = _minimum
-                            valueSet = True
+                            _nullableValue = _minimum
+                            nullableValueSet = True
                         ElseIf _minimum > _nullableValue AndAlso PropSetOutOfRangeMode = OutOfRangeModes.Reject Then
                             OnOutOfRangeRejected(EventArgs.Empty)
                         End If
@@ -520,8 +520,8 @@ Partial Public Class NumberBox
                 ' value. MinimumChanged is not raised.
                 If Me.Text = String.Empty AndAlso Not Me.Focused AndAlso Me.BlankMode <> BlankModes.Accept Then
                     OnBlankConverted(EventArgs.Empty)
-                    _value = value
-                    valueSet = True
+                    _nullableValue = value
+                    nullableValueSet = True
                 ElseIf Me.Text <> String.Empty AndAlso Not Me.Focused Then
                     If _nullableValue IsNot Nothing AndAlso _maximum < _nullableValue Then
                         If _maximum < _nullableValue AndAlso PropSetOutOfRangeMode = OutOfRangeModes.ConvertToNearestRangeEnd Then
@@ -549,7 +549,7 @@ Partial Public Class NumberBox
 
     <Category("Behavior"), _
     Description("Indicates how user entered out of range values are treated."), _
-    DefaultValue(OutOfRangeModes.ConvertToNearestRangeEnd)> _
+    DefaultValue(OutOfRangeModes.Accept)> _
     Public Property InputOutOfRangeMode() As OutOfRangeModes
         Get
             Return _InputOutOfRangeMode
@@ -648,7 +648,7 @@ Partial Public Class NumberBox
 
     <Category("Behavior"), _
     Description("Indicates how out of range values resulting from changes to the Minimum or Maximum are treated."), _
-    DefaultValue(OutOfRangeModes.ConvertToNearestRangeEnd)> _
+    DefaultValue(OutOfRangeModes.Accept)> _
     Public Property PropSetOutOfRangeMode() As OutOfRangeModes
         Get
             Return _PropSetOutOfRangeMode
@@ -1398,9 +1398,10 @@ Partial Public Class NumberBox
                 Me.Text = String.Empty
             End If
         ElseIf number.HasValue OrElse MyClass.BlankMode <> BlankModes.Reject Then
-            ' When decimals are off the next step truncates toward zero rather than rounding: 2.7
+            ' A blank reaches here only under ConvertToZeroOrNearestRangeEnd, and shows as 0. When
+            ' decimals are off the next step truncates toward zero rather than rounding: 2.7
             ' shows as 2 and -2.7 as -2.
-            Dim valueLocal = number.Value
+            Dim valueLocal = number.GetValueOrDefault()
 
             ' In case AllowDecimal was set to false after the constructor was run.
             If Not Me.AllowDecimal Then valueLocal = Decimal.Truncate(valueLocal)

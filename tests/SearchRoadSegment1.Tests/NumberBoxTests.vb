@@ -1,3 +1,4 @@
+Imports System.ComponentModel
 Imports System.Globalization
 Imports Xunit
 
@@ -94,6 +95,8 @@ Public Class NumberBoxTests
         Using form As TestForm = Focused(converting)
             converting.SelectAll()
             Keyboard.Type(converting, vbBack)
+            ' A new Format shows the emptied box again.
+            converting.Format = "0.0"
             form.LeaveControl()
             Assert.Equal(5D, converting.NullableValue)
         End Using
@@ -138,6 +141,27 @@ Public Class NumberBoxTests
             Assert.Equal(12D, converted.OutOfRangeValue)
             Assert.Equal("10", converting.Text)
         End Using
+        ' The designer keeps a mode that differs from the default.
+        Assert.True(TypeDescriptor.GetProperties(converting)("InputOutOfRangeMode").ShouldSerializeValue(converting))
+    End Sub
+
+    <Fact>
+    Public Sub ARangeEndSetPastTheOtherMovesItAndTheValueThere()
+        Dim converting As New NumberBox With {.Maximum = 10D, .NullableValue = 5D, .PropSetOutOfRangeMode = NumberBox.OutOfRangeModes.ConvertToNearestRangeEnd}
+        converting.Minimum = 20D
+        Assert.Equal(20D, converting.Maximum)
+        Assert.Equal(20D, converting.NullableValue)
+        Assert.Equal(20D, converting.Value)
+        Assert.True(TypeDescriptor.GetProperties(converting)("PropSetOutOfRangeMode").ShouldSerializeValue(converting))
+        ' A box left blank outside Accept takes the one value the range has left.
+        Dim blank As New NumberBox With {.BlankMode = NumberBox.BlankModes.ConvertToZeroOrNearestRangeEnd, .Maximum = 10D}
+        blank.Text = ""
+        blank.Minimum = 20D
+        Assert.Equal(20D, blank.NullableValue)
+        Assert.Equal("20", blank.Text)
+        blank.Text = ""
+        blank.Maximum = 5D
+        Assert.Equal(5D, blank.NullableValue)
     End Sub
 
 End Class
