@@ -405,7 +405,7 @@ Partial Public Class NumberBox
                             End If
                         End If
                     ElseIf PropSetOutOfRangeMode = OutOfRangeModes.ConvertToNearestRangeEnd Then
-                        OnOutOfRangeConverted(Me, New OutOfRangeConvertedEventArgs(_nullableValue, _maximum, _minimum, _maximum))
+                        OnOutOfRangeConverted(Me, New OutOfRangeConvertedEventArgs(_nullableValue, _minimum, _minimum, _maximum))
                         _nullableValue = _minimum
                         nullableValueSet = True
                     End If
@@ -1895,7 +1895,7 @@ Partial Public Class NumberBox
         Dim proposed = GetProposedText(partialText)
         ' InvalidKey carries the whole proposed text, not just the key.
         Dim validText As Boolean = ValidateText(GetProposedText(partialText), Not Me.Focused)
-        If Not validText Then OnInvalidKey(Me, New InvalidKeyEventArgs(proposed))
+        If Not validText And SendEventOnInvalidKey Then OnInvalidKey(Me, New InvalidKeyEventArgs(proposed))
 
         Return validText
     End Function
