@@ -65,7 +65,7 @@ Partial Public Class frmSearchSegment
 
         lIndex = GetIndexNumberFromLayerName(pMxDoc, "Search Segment")
 
-        If lIndex > 1 Then
+        If lIndex > -1 Then
             Dim pGPsegsearch As IGeoProcessor2 = New GeoProcessor
             ' The geoprocessor's workspace environment decides where the Search_Segment table is
             ' created. Only paths containing ".gdb" or ".mdb" open a workspace; any other value
@@ -157,8 +157,8 @@ Partial Public Class frmSearchSegment
 
         ' GetTextElements fills m_strRoute and the limit fields from the first Search Segment row.
         ' It must run before the definition expression below and before any of the measure boxes
-        ' are filled.
-        GetTextElements(pFeatureLayer2)
+        ' are filled. Without the layer there is no stored segment, and the fields stay empty.
+        If Not pFeatureLayer2 Is Nothing Then GetTextElements(pFeatureLayer2)
 
         pFLD1 = Nothing
 

@@ -47,10 +47,10 @@ Partial Public Class frmSearchSegment
         'Check the fields collection being passed and use SetDefaultValues method to add defauls to same collection
         Dim objectClassDescription As IObjectClassDescription = New ObjectClassDescription
 
-        ' With no fields passed in, the table gets only the required fields plus one string field.
-        ' The row writes below expect the layout from CreateFieldsCollectionForTable.
+        ' With no fields passed in, the table gets the layout from CreateFieldsCollectionForTable,
+        ' which the row writes below expect, plus one string field.
         If fields Is Nothing Then
-            fields = objectClassDescription.RequiredFields
+            fields = CreateFieldsCollectionForTable()
 
             Dim fieldsEdit As IFieldsEdit = fields
             Dim fld As IField = New Field

@@ -107,6 +107,12 @@ Partial Public Class frmSearchSegment
             End If
 
         Next
+        ' PopulateForm builds no Search Segment layer on a workspace that is neither a file nor a
+        ' personal geodatabase, and then there is no row to store the segment in.
+        If pFLSearchSegment Is Nothing Then
+            MsgBox("No Search Segment layer!  The workspace must be a file or personal geodatabase.")
+            Exit Sub
+        End If
 
         'Limit1 Point information
         pQueryFilter = New QueryFilterClass

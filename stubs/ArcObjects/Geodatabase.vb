@@ -88,20 +88,11 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Class
 
     Public Interface IObjectClassDescription
-        ReadOnly Property RequiredFields As IFields
     End Interface
 
-    ''' <summary>Describes a plain table: its only required field is the object id.</summary>
+    ''' <summary>Describes a plain table; the add-in creates one and calls none of its members.</summary>
     Public Class ObjectClassDescription
         Implements IObjectClassDescription
-
-        Public ReadOnly Property RequiredFields As IFields Implements IObjectClassDescription.RequiredFields
-            Get
-                Dim result As New Fields
-                result.AddField(New Field With {.Name = "OBJECTID", .AliasName = "OBJECTID", .Type = esriFieldType.esriFieldTypeOID})
-                Return result
-            End Get
-        End Property
     End Class
 
     ''' <summary>The names that a field check had to change.</summary>

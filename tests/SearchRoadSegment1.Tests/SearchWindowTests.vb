@@ -61,6 +61,33 @@ Public Class SearchWindowTests
         Assert.Equal(4789.5547D, window.nbxPairMeasure1Feet.Value)
         Assert.Equal(44356.8151D, window.nbxOffsetMeasure2Feet.Value)
         Assert.Equal(39567.2604D, window.nbxMeasureLengthFeet.Value)
+
+        ' Without a fields collection CreateTable gives the same layout and default row.
+        Dim table As ITable = window.CreateTable(New Workspace(Path.GetDirectoryName(Environment.GetEnvironmentVariable("ARCMAP_WORKSPACE"))), "Other_Segment", Nothing)
+        Assert.Equal("10TH AVE PVERD", ArcMapSession.Stored(CType(table, IFeatureClass).Search(Nothing, False).NextFeature(), "ROUTE_NAME"))
+
+        ' A Search Segment layer that reads another workspace is rebuilt on the current one, even
+        ' at the top of the map.
+        ArcMapSession.CloseWindows()
+        map.DeleteLayer(ArcMapSession.FocusMapLayer("Search Limit 1 Pair Names"))
+        map.DeleteLayer(ArcMapSession.FocusMapLayer("Search Limit 2 Pair Names"))
+        Dim other As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"), "Other.gdb")
+        Directory.CreateDirectory(other)
+        Environment.SetEnvironmentVariable("ARCMAP_WORKSPACE", other)
+        window = ArcMapSession.OpenSearchWindow()
+        Assert.Equal(other, window.GetPathForALayer(ArcMapSession.FocusMapLayer("Search Segment")))
+    End Sub
+
+    <Fact>
+    Public Sub OnAWorkspaceThatIsNoGeodatabaseTheWindowOpensWithNoSegmentAndSubmitSaysSo()
+        ArcMapSession.Restart(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"), "Plain"))
+        Dim window As frmSearchSegment = Nothing
+        Assert.Empty(ArcMapSession.ClosingMessageBoxes(Sub() window = ArcMapSession.OpenSearchWindow()))
+        Assert.Equal("10TH AVE PVERD", window.cboRoutes.Text)
+        window.cboCrossStreet1.SelectedItem = "CEDAR ST"
+        window.cboCrossStreet2.SelectedItem = "PALM DR (S)"
+        Dim messages As List(Of String) = ArcMapSession.ClosingMessageBoxes(Sub() window.Button1.PerformClick())
+        Assert.Equal("No Search Segment layer!  The workspace must be a file or personal geodatabase.", messages.Single())
     End Sub
 
     <Fact>
