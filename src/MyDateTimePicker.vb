@@ -1068,10 +1068,12 @@ Public Class MyDateTimePicker
                 d = Today.Day.ToString
             End If
             ' Cuts the day to the month's length: "04/31/2024" gives 30 April. In February of a
-            ' leap year the day is left as typed.
+            ' leap year the day is cut to 29.
             If d > m_iLastDayOfMonth(m - 1) Then
                 If Not m = 2 Or (m = 2 And Not Date.IsLeapYear(y)) Then
                     d = m_iLastDayOfMonth(m - 1).ToString
+                Else
+                    d = "29"
                 End If
             End If
             Dim dv As Date = New Date(y, m, d)

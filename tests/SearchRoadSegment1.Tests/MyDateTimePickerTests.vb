@@ -107,6 +107,18 @@ Public Class MyDateTimePickerTests
             form.LeaveControl()
             Assert.Equal(New Date(2024, 5, 6), picker.Value)
         End Using
+        ' A day past the end of a leap February is cut to 29 before it steps.
+        Dim leap As New MyDateTimePicker
+        Using form As New TestForm(leap)
+            Dim box As MaskedTextBox = MaskedBox(leap)
+            Keyboard.Type(box, "01302024")
+            box.SelectionStart = 0
+            Keyboard.Type(box, "02")
+            Assert.Equal("02/30/2024", box.Text)
+            box.SelectionStart = 4
+            Keyboard.Press(box, Keys.Up)
+            Assert.Equal("02/01/2024", box.Text)
+        End Using
     End Sub
 
 End Class
