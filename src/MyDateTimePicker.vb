@@ -281,26 +281,26 @@ Public Class MyDateTimePicker
     ''' all-white render gives 1.
     ''' </summary>
     Private Function getCoverSize() As Integer
-        Dim GDI_Canvas As Graphics = CreateGraphics()
-        Dim b As New Bitmap(Width, Height)
-        DrawToBitmap(b, New Rectangle(0, 0, Width, Height))
-        For I As Integer = b.Width - 3 To 0 Step -1
-            For j As Integer = b.Height - 2 To 2 Step -1
-                Dim CurrentPixel As Color = b.GetPixel(I, j)
-                If (CurrentPixel.A <> Color.White.A) _
-                     Or (CurrentPixel.R <> Color.White.R) _
-                     Or (CurrentPixel.G <> Color.White.G) _
-                     Or (CurrentPixel.B <> Color.White.B) Then
-                    If CurrentPixel.R = 0 And _
-                       CurrentPixel.G = 0 And _
-                       CurrentPixel.B = 0 Then
-                        Return Width - 18 - 5
-                    Else
-                        Return Width - 35 - 5
+        Using GDI_Canvas As Graphics = CreateGraphics(), b As New Bitmap(Width, Height)
+            DrawToBitmap(b, New Rectangle(0, 0, Width, Height))
+            For I As Integer = b.Width - 3 To 0 Step -1
+                For j As Integer = b.Height - 2 To 2 Step -1
+                    Dim CurrentPixel As Color = b.GetPixel(I, j)
+                    If (CurrentPixel.A <> Color.White.A) _
+                         Or (CurrentPixel.R <> Color.White.R) _
+                         Or (CurrentPixel.G <> Color.White.G) _
+                         Or (CurrentPixel.B <> Color.White.B) Then
+                        If CurrentPixel.R = 0 And _
+                           CurrentPixel.G = 0 And _
+                           CurrentPixel.B = 0 Then
+                            Return Width - 18 - 5
+                        Else
+                            Return Width - 35 - 5
+                        End If
                     End If
-                End If
+                Next
             Next
-        Next
+        End Using
         Return 1
     End Function
 #End Region
@@ -1500,7 +1500,7 @@ Public Class MyDateTimePicker
                     Dim C As Integer = YP(0)
                     y = Now.Year.ToString
                     dv = New Date(y, m, d)
-                    If dv <= m_DTP.MinDate Then
+                    If dv < m_DTP.MinDate Then
                         dv = m_DTP.MinDate
                         Corrected = True
                     ElseIf dv > m_DTP.MaxDate Then
@@ -1521,7 +1521,7 @@ Public Class MyDateTimePicker
                 ElseIf y.Contains(" ") Then
                     y = Now.Year.ToString
                     dv = New Date(y, m, d)
-                    If dv <= m_DTP.MinDate Then
+                    If dv < m_DTP.MinDate Then
                         dv = m_DTP.MinDate
                         Corrected = True
                     ElseIf dv > m_DTP.MaxDate Then
@@ -1538,8 +1538,8 @@ Public Class MyDateTimePicker
                         End If
 
                         dv = New Date(y, m, d)
-                        ' <= Mtb mindate and >= Mtb maxdate
-                        If dv <= m_DTP.MinDate Then
+                        ' < Mtb mindate and > Mtb maxdate
+                        If dv < m_DTP.MinDate Then
                             dv = m_DTP.MinDate
                             Corrected = True
                         ElseIf dv > m_DTP.MaxDate Then
@@ -1551,11 +1551,11 @@ Public Class MyDateTimePicker
                         If y <= m_mtbHigh2DigitYear Then
                             y = (m_mtbHigh2DigitCentury + CInt(y)).ToString
                         ElseIf y < 100 Then
-                            y = (m_mtbHigh2DigitYear + CInt(y)).ToString
+                            y = (m_mtbHigh2DigitCentury - 100 + CInt(y)).ToString
                         End If
 
                         dv = New Date(y, m, d)
-                        ' <= Mtb mindate and >= Mtb maxdate
+                        ' < Mtb mindate and > Mtb maxdate
                         If dv < m_DTP.MinDate Then
                             dv = m_DTP.MinDate
                             Corrected = True
@@ -1566,8 +1566,8 @@ Public Class MyDateTimePicker
                         If m_DTP.Value <> dv Then m_DTP.Value = dv
                     Else
                         dv = New Date(y, m, d)
-                        ' <= Mtb mindate and >= Mtb maxdate
-                        If dv <= m_DTP.MinDate Then
+                        ' < Mtb mindate and > Mtb maxdate
+                        If dv < m_DTP.MinDate Then
                             dv = m_DTP.MinDate
                             Corrected = True
                         ElseIf dv > m_DTP.MaxDate Then
@@ -1892,7 +1892,7 @@ Public Class MyDateTimePicker
                     End If
                 End If
                 Dim dv As Date = New Date(y, m, d)
-                If dv <= m_DTP.MinDate Then
+                If dv < m_DTP.MinDate Then
                     dv = m_DTP.MinDate
                     Corrected = True
                 ElseIf dv > m_DTP.MaxDate Then
