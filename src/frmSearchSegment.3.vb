@@ -430,6 +430,7 @@ Partial Public Class frmSearchSegment
                 End If
 
             End If
+            Marshal.ReleaseComObject(pFeatureCursor)
         End If
 
     End Sub

@@ -443,8 +443,7 @@ Partial Public Class frmSearchSegment
             ChangeLineColor(pFLayer)
 
         Catch ex As Exception
-            Console.WriteLine(ex.Message)
-            Console.WriteLine(pGeoprocessor.GetMessages(sMsg))
+            MessageBox.Show(ex.Message & vbNewLine & pGeoprocessor.GetMessages(sMsg), "Make Route Event Layer error")
         End Try
 
     End Sub

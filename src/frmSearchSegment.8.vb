@@ -144,6 +144,7 @@ Partial Public Class frmSearchSegment
      fldMeasure & " >= " & (Convert.ToDouble(nbxPairMeasure2Feet.Value) - 0.0001).ToString("0.0000") & " AND " &
      fldMeasure & " <= " & (Convert.ToDouble(nbxPairMeasure2Feet.Value) + 0.0001).ToString("0.0000")
         pFCursor = m_FLPairLimit1.Search(pQueryFilter, False)
+        Marshal.ReleaseComObject(pFCursor)
         pFCursor = m_FLPairLimit2.Search(pQueryFilter, False)
 
 
@@ -240,10 +241,12 @@ Partial Public Class frmSearchSegment
                 Else
                     MsgBox("Invalid Route!  Please select a new Route.")
                 End If
+                Marshal.ReleaseComObject(pSearchFCursor)
                 Exit Sub
             End If
         Else
             MsgBox("Invalid Data!  Please change the segment description data.")
+            Marshal.ReleaseComObject(pSearchFCursor)
             Exit Sub
         End If
         Marshal.ReleaseComObject(pSearchFCursor)
@@ -366,7 +369,7 @@ Partial Public Class frmSearchSegment
                             If dblHoriz_Dist * dWidthScale >= dblVert_Dist * dWidthScale Then
                                 pTransformation.ScaleRatio = dblHoriz_Dist * dWidthScale
                             Else
-                                pTransformation.ScaleRatio = dblVert_Dist + dWidthScale
+                                pTransformation.ScaleRatio = dblVert_Dist * dWidthScale
                             End If
                         End If
                     Else
@@ -398,6 +401,7 @@ Partial Public Class frmSearchSegment
             pGPResult = Nothing
         Catch ex As Exception
             Dim strErrMsg = pGeoProcessor.GetMessages(message)
+            MessageBox.Show(ex.Message & vbNewLine & strErrMsg, "Minimum Bounding Geometry error")
         End Try
     End Sub
     ''' <summary>
