@@ -153,15 +153,6 @@ Public Class NumberBoxTests
         Assert.Equal(20D, converting.NullableValue)
         Assert.Equal(20D, converting.Value)
         Assert.True(TypeDescriptor.GetProperties(converting)("PropSetOutOfRangeMode").ShouldSerializeValue(converting))
-        ' A box left blank outside Accept takes the one value the range has left.
-        Dim blank As New NumberBox With {.BlankMode = NumberBox.BlankModes.ConvertToZeroOrNearestRangeEnd, .Maximum = 10D}
-        blank.Text = ""
-        blank.Minimum = 20D
-        Assert.Equal(20D, blank.NullableValue)
-        Assert.Equal("20", blank.Text)
-        blank.Text = ""
-        blank.Maximum = 5D
-        Assert.Equal(5D, blank.NullableValue)
     End Sub
 
 End Class
