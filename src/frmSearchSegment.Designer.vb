@@ -7,18 +7,18 @@ Partial Class frmSearchSegment
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
-        Me.cboRotate = New System.Windows.Forms.CheckBox()
+        Me.chkRotate = New System.Windows.Forms.CheckBox()
         Me.lblMeasLength = New System.Windows.Forms.Label()
         Me.lblOffset2Measure = New System.Windows.Forms.Label()
         Me.lblPairNames2Measure = New System.Windows.Forms.Label()
         Me.lblOffset1Measure = New System.Windows.Forms.Label()
-        Me.ibiPairNames1Measure = New System.Windows.Forms.Label()
+        Me.lblPairNames1Measure = New System.Windows.Forms.Label()
         Me.lblDistanceUnits = New System.Windows.Forms.Label()
         Me.lblRouteName = New System.Windows.Forms.Label()
         Me.lblPrimaryStreet = New System.Windows.Forms.Label()
         Me.cmdCancel = New System.Windows.Forms.Button()
         Me.gbxLimit2 = New System.Windows.Forms.GroupBox()
-        Me.Label2 = New System.Windows.Forms.Label()
+        Me.lblMax2 = New System.Windows.Forms.Label()
         Me.lblMaxOffset2 = New System.Windows.Forms.Label()
         Me.nbxDistance2 = New SearchRoadSegment1.NumberBox(Me.components)
         Me.lblDirection2 = New System.Windows.Forms.Label()
@@ -27,7 +27,7 @@ Partial Class frmSearchSegment
         Me.cboDirection2 = New System.Windows.Forms.ComboBox()
         Me.cboCrossStreet2 = New System.Windows.Forms.ComboBox()
         Me.gbxLimit1 = New System.Windows.Forms.GroupBox()
-        Me.Label1 = New System.Windows.Forms.Label()
+        Me.lblMax1 = New System.Windows.Forms.Label()
         Me.lblMaxOffset1 = New System.Windows.Forms.Label()
         Me.nbxDistance1 = New SearchRoadSegment1.NumberBox(Me.components)
         Me.lblDirection1 = New System.Windows.Forms.Label()
@@ -48,20 +48,20 @@ Partial Class frmSearchSegment
         Me.nbxPairMeasure2Feet = New SearchRoadSegment1.NumberBox(Me.components)
         Me.nbxOffsetMeasure1Feet = New SearchRoadSegment1.NumberBox(Me.components)
         Me.nbxPairMeasure1Feet = New SearchRoadSegment1.NumberBox(Me.components)
-        Me.Button1 = New System.Windows.Forms.Button()
+        Me.cmdSubmit = New System.Windows.Forms.Button()
         Me.gbxLimit2.SuspendLayout()
         Me.gbxLimit1.SuspendLayout()
         Me.SuspendLayout()
         '
-        'cboRotate
+        'chkRotate
         '
-        Me.cboRotate.AutoSize = True
-        Me.cboRotate.Location = New System.Drawing.Point(93, 435)
-        Me.cboRotate.Name = "cboRotate"
-        Me.cboRotate.Size = New System.Drawing.Size(166, 17)
-        Me.cboRotate.TabIndex = 89
-        Me.cboRotate.Text = "Rotate Dateframe For Best Fit"
-        Me.cboRotate.UseVisualStyleBackColor = True
+        Me.chkRotate.AutoSize = True
+        Me.chkRotate.Location = New System.Drawing.Point(93, 435)
+        Me.chkRotate.Name = "chkRotate"
+        Me.chkRotate.Size = New System.Drawing.Size(166, 17)
+        Me.chkRotate.TabIndex = 89
+        Me.chkRotate.Text = "Rotate Dateframe For Best Fit"
+        Me.chkRotate.UseVisualStyleBackColor = True
         '
         'lblMeasLength
         '
@@ -99,14 +99,14 @@ Partial Class frmSearchSegment
         Me.lblOffset1Measure.TabIndex = 80
         Me.lblOffset1Measure.Text = "Offset 1 Measure:"
         '
-        'ibiPairNames1Measure
+        'lblPairNames1Measure
         '
-        Me.ibiPairNames1Measure.AutoSize = True
-        Me.ibiPairNames1Measure.Location = New System.Drawing.Point(13, 304)
-        Me.ibiPairNames1Measure.Name = "ibiPairNames1Measure"
-        Me.ibiPairNames1Measure.Size = New System.Drawing.Size(117, 13)
-        Me.ibiPairNames1Measure.TabIndex = 79
-        Me.ibiPairNames1Measure.Text = "Pair Names 1 Measure:"
+        Me.lblPairNames1Measure.AutoSize = True
+        Me.lblPairNames1Measure.Location = New System.Drawing.Point(13, 304)
+        Me.lblPairNames1Measure.Name = "lblPairNames1Measure"
+        Me.lblPairNames1Measure.Size = New System.Drawing.Size(117, 13)
+        Me.lblPairNames1Measure.TabIndex = 79
+        Me.lblPairNames1Measure.Text = "Pair Names 1 Measure:"
         '
         'lblDistanceUnits
         '
@@ -148,7 +148,7 @@ Partial Class frmSearchSegment
         '
         'gbxLimit2
         '
-        Me.gbxLimit2.Controls.Add(Me.Label2)
+        Me.gbxLimit2.Controls.Add(Me.lblMax2)
         Me.gbxLimit2.Controls.Add(Me.lblMaxOffset2)
         Me.gbxLimit2.Controls.Add(Me.nbxDistance2)
         Me.gbxLimit2.Controls.Add(Me.lblDirection2)
@@ -163,14 +163,14 @@ Partial Class frmSearchSegment
         Me.gbxLimit2.TabStop = False
         Me.gbxLimit2.Text = "Limit 2"
         '
-        'Label2
+        'lblMax2
         '
-        Me.Label2.AutoSize = True
-        Me.Label2.Location = New System.Drawing.Point(246, 53)
-        Me.Label2.Name = "Label2"
-        Me.Label2.Size = New System.Drawing.Size(30, 13)
-        Me.Label2.TabIndex = 17
-        Me.Label2.Text = "Max:"
+        Me.lblMax2.AutoSize = True
+        Me.lblMax2.Location = New System.Drawing.Point(246, 53)
+        Me.lblMax2.Name = "lblMax2"
+        Me.lblMax2.Size = New System.Drawing.Size(30, 13)
+        Me.lblMax2.TabIndex = 17
+        Me.lblMax2.Text = "Max:"
         '
         'lblMaxOffset2
         '
@@ -249,7 +249,7 @@ Partial Class frmSearchSegment
         '
         'gbxLimit1
         '
-        Me.gbxLimit1.Controls.Add(Me.Label1)
+        Me.gbxLimit1.Controls.Add(Me.lblMax1)
         Me.gbxLimit1.Controls.Add(Me.lblMaxOffset1)
         Me.gbxLimit1.Controls.Add(Me.nbxDistance1)
         Me.gbxLimit1.Controls.Add(Me.lblDirection1)
@@ -264,14 +264,14 @@ Partial Class frmSearchSegment
         Me.gbxLimit1.TabStop = False
         Me.gbxLimit1.Text = "Limit 1"
         '
-        'Label1
+        'lblMax1
         '
-        Me.Label1.AutoSize = True
-        Me.Label1.Location = New System.Drawing.Point(246, 54)
-        Me.Label1.Name = "Label1"
-        Me.Label1.Size = New System.Drawing.Size(30, 13)
-        Me.Label1.TabIndex = 16
-        Me.Label1.Text = "Max:"
+        Me.lblMax1.AutoSize = True
+        Me.lblMax1.Location = New System.Drawing.Point(246, 54)
+        Me.lblMax1.Name = "lblMax1"
+        Me.lblMax1.Size = New System.Drawing.Size(30, 13)
+        Me.lblMax1.TabIndex = 16
+        Me.lblMax1.Text = "Max:"
         '
         'lblMaxOffset1
         '
@@ -582,14 +582,14 @@ Partial Class frmSearchSegment
         Me.nbxPairMeasure1Feet.Text = "0.00 Feet"
         Me.nbxPairMeasure1Feet.Value = New Decimal(New Integer() {0, 0, 0, 0})
         '
-        'Button1
+        'cmdSubmit
         '
-        Me.Button1.Location = New System.Drawing.Point(12, 429)
-        Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(75, 23)
-        Me.Button1.TabIndex = 95
-        Me.Button1.Text = "Submit"
-        Me.Button1.UseVisualStyleBackColor = True
+        Me.cmdSubmit.Location = New System.Drawing.Point(12, 429)
+        Me.cmdSubmit.Name = "cmdSubmit"
+        Me.cmdSubmit.Size = New System.Drawing.Size(75, 23)
+        Me.cmdSubmit.TabIndex = 95
+        Me.cmdSubmit.Text = "Submit"
+        Me.cmdSubmit.UseVisualStyleBackColor = True
         '
         'frmSearchSegment
         '
@@ -597,13 +597,13 @@ Partial Class frmSearchSegment
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.AutoScroll = True
         Me.ClientSize = New System.Drawing.Size(370, 466)
-        Me.Controls.Add(Me.Button1)
+        Me.Controls.Add(Me.cmdSubmit)
         Me.Controls.Add(Me.nbxMeasureLengthMiles)
         Me.Controls.Add(Me.nbxOffsetMeasure2Miles)
         Me.Controls.Add(Me.nbxPairMeasure2Miles)
         Me.Controls.Add(Me.nbxOffsetMeasure1Miles)
         Me.Controls.Add(Me.nbxPairMeasure1Miles)
-        Me.Controls.Add(Me.cboRotate)
+        Me.Controls.Add(Me.chkRotate)
         Me.Controls.Add(Me.nbxMeasureLengthFeet)
         Me.Controls.Add(Me.nbxOffsetMeasure2Feet)
         Me.Controls.Add(Me.nbxPairMeasure2Feet)
@@ -613,7 +613,7 @@ Partial Class frmSearchSegment
         Me.Controls.Add(Me.lblOffset2Measure)
         Me.Controls.Add(Me.lblPairNames2Measure)
         Me.Controls.Add(Me.lblOffset1Measure)
-        Me.Controls.Add(Me.ibiPairNames1Measure)
+        Me.Controls.Add(Me.lblPairNames1Measure)
         Me.Controls.Add(Me.lblDistanceUnits)
         Me.Controls.Add(Me.lblRouteName)
         Me.Controls.Add(Me.lblPrimaryStreet)

@@ -295,7 +295,7 @@ Partial Public Class frmSearchSegment
 
                     'Zoom map to scale
                     Dim lw As Double = 0
-                    If cboRotate.Checked = True Then
+                    If chkRotate.Checked = True Then
                         Dim strPossibleAnchor As String = ""
                         ' Brings the orientation into 0..360, e.g. -30 becomes 330.
                         If orientationvalue < 0 Then orientationvalue = 360.0 + orientationvalue
@@ -350,7 +350,7 @@ Partial Public Class frmSearchSegment
 
                     pTransformation = pActiveView.ScreenDisplay.DisplayTransformation
 
-                    If cboRotate.Checked = True Then
+                    If chkRotate.Checked = True Then
                         If dHeightScale > dWidthScale Then
                             ' A view taller than wide shifts the rotation a further quarter turn,
                             ' e.g. 30 becomes 300 and 120 becomes 210.
@@ -436,25 +436,25 @@ Partial Public Class frmSearchSegment
     ''' <summary>
     ''' Marks the button as busy while the search runs, then restores it and hides the form.
     ''' </summary>
-    Private Sub Button1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button1.Click
+    Private Sub Button1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdSubmit.Click
         Dim l_BackColor As System.Drawing.Color
-        Button1.Text = "Processing"
-        l_BackColor = Button1.BackColor
-        Button1.BackColor = System.Drawing.Color.Coral
+        cmdSubmit.Text = "Processing"
+        l_BackColor = cmdSubmit.BackColor
+        cmdSubmit.BackColor = System.Drawing.Color.Coral
         ' Repaints now so the busy state shows before the synchronous map work starts.
         Me.Refresh()
         ' A zero segment length, or a form that has not finished loading, leaves the map
         ' untouched.
         If nbxMeasureLengthFeet.Value = 0 Or m_FormLoaded = False Then
-            Button1.Text = "Submit"
-            Button1.BackColor = l_BackColor
+            cmdSubmit.Text = "Submit"
+            cmdSubmit.BackColor = l_BackColor
             Exit Sub
         End If
         SetMapLayerDisplay()
         My.ArcMap.Document.ActiveView.Refresh()
 
-        Button1.Text = "Submit"
-        Button1.BackColor = l_BackColor
+        cmdSubmit.Text = "Submit"
+        cmdSubmit.BackColor = l_BackColor
         Me.Hide()
     End Sub
 End Class

@@ -23,7 +23,7 @@ Partial Public Class frmSearchSegment
     Friend WithEvents nbxPairMeasure2Miles As SearchRoadSegment1.NumberBox
     Friend WithEvents nbxOffsetMeasure1Miles As SearchRoadSegment1.NumberBox
     Friend WithEvents nbxPairMeasure1Miles As SearchRoadSegment1.NumberBox
-    Friend WithEvents cboRotate As System.Windows.Forms.CheckBox
+    Friend WithEvents chkRotate As System.Windows.Forms.CheckBox
     Friend WithEvents nbxMeasureLengthFeet As SearchRoadSegment1.NumberBox
     Friend WithEvents nbxOffsetMeasure2Feet As SearchRoadSegment1.NumberBox
     Friend WithEvents nbxPairMeasure2Feet As SearchRoadSegment1.NumberBox
@@ -33,13 +33,13 @@ Partial Public Class frmSearchSegment
     Friend WithEvents lblOffset2Measure As System.Windows.Forms.Label
     Friend WithEvents lblPairNames2Measure As System.Windows.Forms.Label
     Friend WithEvents lblOffset1Measure As System.Windows.Forms.Label
-    Friend WithEvents ibiPairNames1Measure As System.Windows.Forms.Label
+    Friend WithEvents lblPairNames1Measure As System.Windows.Forms.Label
     Friend WithEvents lblDistanceUnits As System.Windows.Forms.Label
     Friend WithEvents lblRouteName As System.Windows.Forms.Label
     Friend WithEvents lblPrimaryStreet As System.Windows.Forms.Label
     Friend WithEvents cmdCancel As System.Windows.Forms.Button
     Friend WithEvents gbxLimit2 As System.Windows.Forms.GroupBox
-    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents lblMax2 As System.Windows.Forms.Label
     Friend WithEvents lblMaxOffset2 As System.Windows.Forms.Label
     Friend WithEvents nbxDistance2 As SearchRoadSegment1.NumberBox
     Friend WithEvents lblDirection2 As System.Windows.Forms.Label
@@ -48,7 +48,7 @@ Partial Public Class frmSearchSegment
     Friend WithEvents cboDirection2 As System.Windows.Forms.ComboBox
     Friend WithEvents cboCrossStreet2 As System.Windows.Forms.ComboBox
     Friend WithEvents gbxLimit1 As System.Windows.Forms.GroupBox
-    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents lblMax1 As System.Windows.Forms.Label
     Friend WithEvents lblMaxOffset1 As System.Windows.Forms.Label
     Friend WithEvents nbxDistance1 As SearchRoadSegment1.NumberBox
     Friend WithEvents lblDirection1 As System.Windows.Forms.Label
@@ -59,7 +59,7 @@ Partial Public Class frmSearchSegment
     Friend WithEvents cboUnits As System.Windows.Forms.ComboBox
     Friend WithEvents cboRoutes As System.Windows.Forms.ComboBox
     Friend WithEvents cboPrimaryRoads As System.Windows.Forms.ComboBox
-    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents cmdSubmit As System.Windows.Forms.Button
 
     ''' <summary>
     ''' Layers stay Nothing until assigned; any use must come after assignment or it fails with a

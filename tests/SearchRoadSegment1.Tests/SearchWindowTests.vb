@@ -86,7 +86,7 @@ Public Class SearchWindowTests
         Assert.Equal("10TH AVE PVERD", window.cboRoutes.Text)
         window.cboCrossStreet1.SelectedItem = "CEDAR ST"
         window.cboCrossStreet2.SelectedItem = "PALM DR (S)"
-        Dim messages As List(Of String) = ArcMapSession.ClosingMessageBoxes(Sub() window.Button1.PerformClick())
+        Dim messages As List(Of String) = ArcMapSession.ClosingMessageBoxes(Sub() window.cmdSubmit.PerformClick())
         Assert.Equal("No Search Segment layer!  The workspace must be a file or personal geodatabase.", messages.Single())
     End Sub
 
@@ -94,14 +94,14 @@ Public Class SearchWindowTests
     Public Sub CancelHidesTheWindowAndTheNextClickShowsItWithItsChoices()
         ArcMapSession.Start()
         Dim window As frmSearchSegment = ArcMapSession.OpenSearchWindow()
-        window.cboRotate.Checked = True
+        window.chkRotate.Checked = True
         window.cmdCancel.PerformClick()
         Assert.False(window.Visible)
 
         Dim again As frmSearchSegment = ArcMapSession.OpenSearchWindow()
         Assert.Same(window, again)
         Assert.True(again.Visible)
-        Assert.True(again.cboRotate.Checked)
+        Assert.True(again.chkRotate.Checked)
     End Sub
 
 End Class

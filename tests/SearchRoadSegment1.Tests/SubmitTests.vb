@@ -25,7 +25,7 @@ Public Class SubmitTests
         Dim window As frmSearchSegment = ChooseSegment()
         Dim refreshes As Integer = 0
         AddHandler app.MxDocument.Map.Refreshed, Sub(sender, e) refreshes += 1
-        window.Button1.PerformClick()
+        window.cmdSubmit.PerformClick()
 
         Assert.False(window.Visible)
         Assert.True(refreshes > 0)
@@ -54,8 +54,8 @@ Public Class SubmitTests
     Public Sub RotateTurnsTheViewAlongTheSegment()
         Dim app As MxApplication = ArcMapSession.Start()
         Dim window As frmSearchSegment = ChooseSegment()
-        window.cboRotate.Checked = True
-        window.Button1.PerformClick()
+        window.chkRotate.Checked = True
+        window.cmdSubmit.PerformClick()
         ' The rectangle's long side runs at azimuth 87.9; a view wider than tall turns by it less 90.
         Assert.Equal(357.886, app.MxDocument.Map.Transformation.Rotation, 3)
         Assert.Equal(24000.0, app.MxDocument.Map.MapScale)
@@ -68,7 +68,7 @@ Public Class SubmitTests
         window.cboCrossStreet2.SelectedItem = "BUCK BLVD"
         Dim refreshes As Integer = 0
         AddHandler app.MxDocument.Map.Refreshed, Sub(sender, e) refreshes += 1
-        window.Button1.PerformClick()
+        window.cmdSubmit.PerformClick()
         Assert.True(window.Visible)
         Assert.Equal(0, refreshes)
         Assert.Equal("OLIVE LAKE BLVD", ArcMapSession.Stored(ArcMapSession.StoredSegment(), "LIMIT2_STREET_NAME"))
@@ -86,7 +86,7 @@ Public Class SubmitTests
         window.cboCrossStreet2.SelectedItem = "ELM ST"
         window.nbxDistance2.Value = 1800D
         Dim scale As Double = app.MxDocument.Map.MapScale
-        Dim messages As List(Of String) = ArcMapSession.ClosingMessageBoxes(Sub() window.Button1.PerformClick())
+        Dim messages As List(Of String) = ArcMapSession.ClosingMessageBoxes(Sub() window.cmdSubmit.PerformClick())
         Assert.Equal({"Location Error: Line is Zero Length and in a Gap." & vbNewLine & "Please expand the road segment length."}, messages)
         Assert.Equal(scale, app.MxDocument.Map.MapScale)
     End Sub
@@ -97,7 +97,7 @@ Public Class SubmitTests
         Dim window As frmSearchSegment = ArcMapSession.OpenSearchWindow()
         Dim routes As ILayer = ArcMapSession.FocusMapLayer("Search Routes")
         CType(routes, IFeatureLayerDefinition2).DefinitionExpression = "ROUTE_NAME <> '10TH AVE PVERD'"
-        Dim messages As List(Of String) = ArcMapSession.ClosingMessageBoxes(Sub() window.Button1.PerformClick())
+        Dim messages As List(Of String) = ArcMapSession.ClosingMessageBoxes(Sub() window.cmdSubmit.PerformClick())
         Assert.Equal({"Invalid Route!  Please select a new Route."}, messages)
     End Sub
 
