@@ -16,27 +16,26 @@ Public Class SearchRoadSegment
     End Sub
 
     Protected Overrides Sub OnClick()
-        Dim firstPass As Boolean = False
         Try
-            Dim StrSpx As frmSearchSegment = Nothing
+            Dim searchForm As frmSearchSegment = Nothing
             Dim existingForm As Form
             ' With no open forms there is nothing to reuse, so a new search window opens at once.
             If Application.OpenForms.Count = 0 Then
-                Dim newFrmStrSearch As New frmSearchSegment
-                newFrmStrSearch.Show()
+                Dim newSearchForm As New frmSearchSegment
+                newSearchForm.Show()
             Else
                 ' Every open frmSearchSegment is shown again, so repeated clicks reuse the window
                 ' instead of opening duplicates.
                 For Each existingForm In Application.OpenForms
                     If TypeOf existingForm Is frmSearchSegment Then
-                        StrSpx = CType(existingForm, frmSearchSegment)
-                        StrSpx.Show()
+                        searchForm = CType(existingForm, frmSearchSegment)
+                        searchForm.Show()
                     End If
                 Next
 
-                If IsNothing(StrSpx) Then
-                    Dim newFrmStrSearch As New frmSearchSegment
-                    newFrmStrSearch.Show()
+                If IsNothing(searchForm) Then
+                    Dim newSearchForm As New frmSearchSegment
+                    newSearchForm.Show()
                 End If
             End If
 

@@ -7,7 +7,7 @@ Imports ESRI.ArcGIS.Geometry
 Partial Public Class frmSearchSegment
     Inherits System.Windows.Forms.Form
 
-    Private Sub DiagramForm1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frmSearchSegment_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' Clears any cancel request set before this handler runs, so closing the form always goes
         ' through.
         If e.Cancel Then e.Cancel = False
@@ -18,7 +18,7 @@ Partial Public Class frmSearchSegment
         Me.Hide()
     End Sub
 
-    Private Sub DiagramForm1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmSearchSegment_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' SelectedIndex 0 needs the list to hold at least one item, or setting it throws. It is
         ' set before Text is read, so the stored strings match the first item.
         cboUnits.SelectedIndex = 0
