@@ -13,27 +13,25 @@ Partial Public Class frmSearchSegment
     Inherits System.Windows.Forms.Form
 
     Private Sub PopulateForm()
-        Dim pMxDoc As IActiveView
+        Dim pActiveView As IActiveView
         Dim lIndex As Integer
         Dim sPath As String
         Dim pMap As IMap
-        Dim pQF As IQueryFilter
-        Dim strSearchRoad As String
-        Dim pFeatureLayer1 As IFeatureLayer
-        Dim pLayer2 As ILayer
+        Dim strSearchSegmentTable As String
+        Dim pFLSearchRoad As IFeatureLayer
+        Dim pOldSearchSegmentLayer As ILayer
         Dim sOldPath As String = ""
         Dim sNewPath As String = ""
-        Dim pFeatureLayer2 As IFeatureLayer
+        Dim pFLSearchSegment As IFeatureLayer
         Dim pFLD1 As IFeatureLayerDefinition2
 
 
-        pMxDoc = My.ArcMap.Document.FocusMap
+        pActiveView = My.ArcMap.Document.FocusMap
         lIndex = -1
         sPath = ""
 
-        pMap = pMxDoc.FocusMap
-        pQF = New QueryFilter
-        lIndex = GetIndexNumberFromLayerName(pMxDoc, "Search Routes")
+        pMap = pActiveView.FocusMap
+        lIndex = GetIndexNumberFromLayerName(pActiveView, "Search Routes")
 
         ' Missing search layers are loaded from their .lyr files, then the index is looked up
         ' again to pick up the added layer.
@@ -44,12 +42,12 @@ Partial Public Class frmSearchSegment
             pGxFile1.Path = sPath
             pMap.AddLayer(pGxLayer1.Layer)
             pGxLayer1 = Nothing
-            lIndex = GetIndexNumberFromLayerName(pMxDoc, "Search Routes")
+            lIndex = GetIndexNumberFromLayerName(pActiveView, "Search Routes")
         End If
 
-        m_FLRoutes = GetFeatureLayerFromLayerIndexNumber(pMxDoc, lIndex)
+        m_FLRoutes = GetFeatureLayerFromLayerIndexNumber(pActiveView, lIndex)
 
-        lIndex = GetIndexNumberFromLayerName(pMxDoc, "Search Road")
+        lIndex = GetIndexNumberFromLayerName(pActiveView, "Search Road")
 
         If lIndex = -1 Then
             Dim pGxLayer2 As IGxLayer = New GxLayer
@@ -58,12 +56,12 @@ Partial Public Class frmSearchSegment
             pGxFile2.Path = sPath
             pMap.AddLayer(pGxLayer2.Layer)
             pGxLayer2 = Nothing
-            lIndex = GetIndexNumberFromLayerName(pMxDoc, "Search Road")
+            lIndex = GetIndexNumberFromLayerName(pActiveView, "Search Road")
         End If
 
-        pFeatureLayer1 = GetFeatureLayerFromLayerIndexNumber(pMxDoc, lIndex)
+        pFLSearchRoad = GetFeatureLayerFromLayerIndexNumber(pActiveView, lIndex)
 
-        lIndex = GetIndexNumberFromLayerName(pMxDoc, "Search Segment")
+        lIndex = GetIndexNumberFromLayerName(pActiveView, "Search Segment")
 
         If lIndex > -1 Then
             Dim pGPsegsearch As IGeoProcessor2 = New GeoProcessor
@@ -71,65 +69,62 @@ Partial Public Class frmSearchSegment
             ' created. Only paths containing ".gdb" or ".mdb" open a workspace; any other value
             ' creates no table.
             sOldPath = CStr(pGPsegsearch.GetEnvironmentValue("workspace"))
-            strSearchRoad = "Search_Segment"
+            strSearchSegmentTable = "Search_Segment"
             Dim pFields As IFields = CreateFieldsCollectionForTable()
-            Dim dtbl As ITable = Nothing
-            Dim factoryType As Type = Nothing
             Dim workspaceFactory As IWorkspaceFactory = Nothing
             Dim workspace As IWorkspace2 = Nothing
             If InStr(sOldPath, ".gdb") > 0 Then
                 workspaceFactory = CType(CreateObject("esriDataSourcesGDB.FileGDBWorkspaceFactory"), IWorkspaceFactory)
                 workspace = CType(workspaceFactory.OpenFromFile(sOldPath, 0), IWorkspace2)
-                dtbl = CreateTable(workspace, strSearchRoad, pFields)
+                CreateTable(workspace, strSearchSegmentTable, pFields)
             ElseIf InStr(sOldPath, ".mdb") > 0 Then
                 workspaceFactory = CType(CreateObject("esriDataSourcesGDB.AccessWorkspaceFactory"), IWorkspaceFactory)
                 workspace = CType(workspaceFactory.OpenFromFile(sOldPath, 0), IWorkspace2)
-                dtbl = CreateTable(workspace, strSearchRoad, pFields)
+                CreateTable(workspace, strSearchSegmentTable, pFields)
             End If
 
-            pLayer2 = CType(GetFeatureLayerFromLayerIndexNumber(pMxDoc, lIndex), ILayer)
+            pOldSearchSegmentLayer = CType(GetFeatureLayerFromLayerIndexNumber(pActiveView, lIndex), ILayer)
 
-            sNewPath = GetPathForALayer(pLayer2)
+            sNewPath = GetPathForALayer(pOldSearchSegmentLayer)
 
             ' If the existing Search Segment layer reads from a different path than the current
             ' workspace, it is removed and rebuilt. The index is then looked up again because
             ' removing a layer shifts the positions.
             If Not sOldPath Is Nothing And Not sNewPath Is Nothing Then
                 If sNewPath <> sOldPath Then
-                    pMap.DeleteLayer(pLayer2)
+                    pMap.DeleteLayer(pOldSearchSegmentLayer)
                     MakeRouteEventLayer()
-                    lIndex = GetIndexNumberFromLayerName(pMxDoc, "Search Segment")
+                    lIndex = GetIndexNumberFromLayerName(pActiveView, "Search Segment")
                 End If
             End If
         End If
 
         ' When no Search Segment layer is in the map, the table is created in the workspace and
         ' the event layer is built. With a workspace that is neither ".gdb" nor ".mdb", lIndex
-        ' stays -1 and pFeatureLayer2 becomes Nothing.
+        ' stays -1 and pFLSearchSegment becomes Nothing.
         If lIndex = -1 Then
             Dim pGPsegsearch As IGeoProcessor2 = New GeoProcessor
             sOldPath = CStr(pGPsegsearch.GetEnvironmentValue("workspace"))
-            strSearchRoad = "Search_Segment"
+            strSearchSegmentTable = "Search_Segment"
             Dim pFields As IFields = CreateFieldsCollectionForTable()
-            Dim dtbl As ITable = Nothing
             If InStr(sOldPath, ".gdb") > 0 Then
                 Dim workspaceFactory As IWorkspaceFactory = CType(CreateObject("esriDataSourcesGDB.FileGDBWorkspaceFactory"), IWorkspaceFactory)
                 Dim workspace As IWorkspace2 = CType(workspaceFactory.OpenFromFile(sOldPath, 0), IWorkspace2)
-                dtbl = CreateTable(workspace, strSearchRoad, pFields)
+                CreateTable(workspace, strSearchSegmentTable, pFields)
                 MakeRouteEventLayer()
-                lIndex = GetIndexNumberFromLayerName(pMxDoc, "Search Segment")
+                lIndex = GetIndexNumberFromLayerName(pActiveView, "Search Segment")
             ElseIf InStr(sOldPath, ".mdb") > 0 Then
                 Dim workspaceFactory As IWorkspaceFactory = CType(CreateObject("esriDataSourcesGDB.AccessWorkspaceFactory"), IWorkspaceFactory)
                 Dim workspace As IWorkspace2 = CType(workspaceFactory.OpenFromFile(sOldPath, 0), IWorkspace2)
-                dtbl = CreateTable(workspace, strSearchRoad, pFields)
+                CreateTable(workspace, strSearchSegmentTable, pFields)
                 MakeRouteEventLayer()
-                lIndex = GetIndexNumberFromLayerName(pMxDoc, "Search Segment")
+                lIndex = GetIndexNumberFromLayerName(pActiveView, "Search Segment")
             End If
         End If
 
-        pFeatureLayer2 = GetFeatureLayerFromLayerIndexNumber(pMxDoc, lIndex)
+        pFLSearchSegment = GetFeatureLayerFromLayerIndexNumber(pActiveView, lIndex)
 
-        lIndex = GetIndexNumberFromLayerName(pMxDoc, "Search Limit 2 Pair Names")
+        lIndex = GetIndexNumberFromLayerName(pActiveView, "Search Limit 2 Pair Names")
 
         If lIndex = -1 Then
             Dim pGxLayer3 As IGxLayer = New GxLayer
@@ -138,12 +133,12 @@ Partial Public Class frmSearchSegment
             pGxFile3.Path = sPath
             pMap.AddLayer(pGxLayer3.Layer)
             pGxLayer3 = Nothing
-            lIndex = GetIndexNumberFromLayerName(pMxDoc, "Search Limit 2 Pair Names")
+            lIndex = GetIndexNumberFromLayerName(pActiveView, "Search Limit 2 Pair Names")
         End If
 
-        m_FLPairLimit2 = GetFeatureLayerFromLayerIndexNumber(pMxDoc, lIndex)
+        m_FLPairLimit2 = GetFeatureLayerFromLayerIndexNumber(pActiveView, lIndex)
 
-        lIndex = GetIndexNumberFromLayerName(pMxDoc, "Search Limit 1 Pair Names")
+        lIndex = GetIndexNumberFromLayerName(pActiveView, "Search Limit 1 Pair Names")
 
         If lIndex = -1 Then
             Dim pGxLayer4 As IGxLayer = New GxLayer
@@ -152,23 +147,23 @@ Partial Public Class frmSearchSegment
             pGxFile4.Path = sPath
             pMap.AddLayer(pGxLayer4.Layer)
             pGxLayer4 = Nothing
-            lIndex = GetIndexNumberFromLayerName(pMxDoc, "Search Limit 1 Pair Names")
+            lIndex = GetIndexNumberFromLayerName(pActiveView, "Search Limit 1 Pair Names")
         End If
 
         ' GetTextElements fills m_strRoute and the limit fields from the first Search Segment row.
         ' It must run before the definition expression below and before any of the measure boxes
         ' are filled. Without the layer there is no stored segment, and the fields stay empty.
-        If Not pFeatureLayer2 Is Nothing Then GetTextElements(pFeatureLayer2)
+        If Not pFLSearchSegment Is Nothing Then GetTextElements(pFLSearchSegment)
 
         pFLD1 = Nothing
 
-        pFLD1 = CType(pFeatureLayer1, IFeatureLayerDefinition2)
+        pFLD1 = CType(pFLSearchRoad, IFeatureLayerDefinition2)
         ' Limits the Search Road layer to the route of the segment that was read.
         pFLD1.DefinitionExpression = fldRoute & " = " & "'" & m_strRoute & "'"
 
         ' lIndex must still hold the "Search Limit 1 Pair Names" index found above. Nothing
         ' between that lookup and this line may reassign it.
-        m_FLPairLimit1 = GetFeatureLayerFromLayerIndexNumber(pMxDoc, lIndex)
+        m_FLPairLimit1 = GetFeatureLayerFromLayerIndexNumber(pActiveView, lIndex)
 
         ' Non-numeric stored values leave the box unchanged instead of failing the conversion.
         If IsNumeric(m_strLimit1_Distance) = True Then
@@ -228,8 +223,8 @@ Partial Public Class frmSearchSegment
         Dim pFeatureCursor As IFeatureCursor
         Dim pFeature As IRow
 
-        Dim lID As Long
-        Dim pMxDoc As IActiveView
+        Dim lID As Integer
+        Dim pActiveView As IActiveView
 
 
         ' This searches the feature class itself, so any layer definition query is ignored. Only
@@ -347,14 +342,14 @@ Partial Public Class frmSearchSegment
         End If
 
         lID = -1
-        pMxDoc = My.ArcMap.Document.FocusMap
-        lID = GetIndexNumberFromLayerName(pMxDoc, "Search Road")
+        pActiveView = My.ArcMap.Document.FocusMap
+        lID = GetIndexNumberFromLayerName(pActiveView, "Search Road")
 
         If lID <> -1 Then
 
 
             Dim pFLLayer2 As IFeatureLayer
-            pFLLayer2 = GetFeatureLayerFromLayerIndexNumber(pMxDoc, CType(lID, Integer))
+            pFLLayer2 = GetFeatureLayerFromLayerIndexNumber(pActiveView, lID)
 
 
 
@@ -363,7 +358,7 @@ Partial Public Class frmSearchSegment
 
             pFLD3 = CType(pFLLayer2, IFeatureLayerDefinition2)
             pFLD3.DefinitionExpression = fldRoute & " = " & "'" & m_strRoute & "'"
-            pMxDoc.Refresh()
+            pActiveView.Refresh()
             pFeatureCursor = Nothing
             ' Searching through the layer applies the definition expression set just above, so
             ' only rows of m_strRoute are returned.
