@@ -15,11 +15,7 @@ Imports ESRI.ArcGIS.CatalogUI
 Partial Public Class frmSearchSegment
     Inherits System.Windows.Forms.Form
 
-#Region "Class-Level Declarations"
-
-#End Region
-
-#Region " Create in-Memory ROUTE_EVENT Table "
+#Region " Create ROUTE_EVENT Table "
     ''' <summary>
     ''' Returns Nothing when there is no workspace. If a table with this name already exists, it is
     ''' opened and returned as it is: the fields argument is ignored and no row is added.
@@ -44,9 +40,6 @@ Partial Public Class frmSearchSegment
         'Assign values
         clsid.Value = "esriGeoDatabase.Object"
 
-        'Check the fields collection being passed and use SetDefaultValues method to add defauls to same collection
-        Dim objectClassDescription As IObjectClassDescription = New ObjectClassDescription
-
         ' With no fields passed in, the table gets the layout from CreateFieldsCollectionForTable,
         ' which the row writes below expect, plus one string field.
         If fields Is Nothing Then
@@ -63,8 +56,6 @@ Partial Public Class frmSearchSegment
             fldEdit.Editable = True
             fldEdit.Length = 100
             fieldsEdit.AddField(fld)
-
-            fields = fieldsEdit
         End If
 
         Dim fieldChecker As IFieldChecker = New FieldChecker
@@ -403,8 +394,6 @@ Partial Public Class frmSearchSegment
         ' earlier search.
         pGeoprocessor.OverwriteOutput = True
 
-        Dim pGeoprocessorResult As ESRI.ArcGIS.Geoprocessing.IGeoProcessorResult = New ESRI.ArcGIS.Geoprocessing.GeoProcessorResult
-
         Dim Params As ESRI.ArcGIS.esriSystem.IVariantArray = New ESRI.ArcGIS.esriSystem.VarArray
 
         Dim sMsg As Object = Nothing
@@ -417,7 +406,7 @@ Partial Public Class frmSearchSegment
             Params.Add("ROUTE_NAME")
             ' The third argument is the event table the tool reads. It is Search_Segment in the
             ' geoprocessor's current workspace.
-            Params.Add(pGeoprocessor.GetEnvironmentValue("workspace") & "\Search_Segment") ' Output Event Feature Class Name
+            Params.Add(pGeoprocessor.GetEnvironmentValue("workspace") & "\Search_Segment")
             ' These are line events: each row is located on the route named by ROUTE_NAME, from
             ' LIMIT1_MEASURE to LIMIT2_MEASURE.
             Params.Add("ROUTE_NAME LINE LIMIT1_MEASURE LIMIT2_MEASURE")
@@ -426,13 +415,11 @@ Partial Public Class frmSearchSegment
             ' that records locating errors.
             Params.Add("#")
             Params.Add("ERROR_FIELD")
-            pGeoprocessorResult = pGeoprocessor.Execute("MakeRouteEventLayer_lr", Params, Nothing)
+            pGeoprocessor.Execute("MakeRouteEventLayer_lr", Params, Nothing)
 
             Dim pActiveView As IActiveView = CType(My.ArcMap.Document.FocusMap, IActiveView)
 
             Dim iLayerIndex As Integer = -1
-            Dim sLayerName As String = ""
-            Dim pMaps As IMap = pActiveView.FocusMap
             Dim pFLayer As IFeatureLayer = Nothing
 
 
@@ -480,7 +467,6 @@ Partial Public Class frmSearchSegment
         pNewColor.Blue = 169
 
         Dim pSimpleRenderer As ESRI.ArcGIS.Carto.ISimpleRenderer = CType(pGeoFLayer.Renderer, ESRI.ArcGIS.Carto.ISimpleRenderer)
-        Dim pLineSymbol As ESRI.ArcGIS.Display.ILineSymbol = CType(pSimpleRenderer.Symbol, ESRI.ArcGIS.Display.ILineSymbol)
         Dim pSimpleLine As ISimpleLineSymbol = New ESRI.ArcGIS.Display.SimpleLineSymbol
 
         pSimpleLine.Color = pNewColor

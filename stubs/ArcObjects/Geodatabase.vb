@@ -87,14 +87,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         End Function
     End Class
 
-    Public Interface IObjectClassDescription
-    End Interface
-
-    ''' <summary>Describes a plain table; the add-in creates one and calls none of its members.</summary>
-    Public Class ObjectClassDescription
-        Implements IObjectClassDescription
-    End Class
-
     ''' <summary>The names that a field check had to change.</summary>
     Public Interface IEnumFieldError
     End Interface
