@@ -22,22 +22,10 @@ Partial Public Class frmSearchSegment
         Dim maps As IMaps
         Dim pMap As IMap
         Dim pMapPrevious As IMap = Nothing
-        Dim pFL As ESRI.ArcGIS.Carto.IFeatureLayer2 = Nothing
-        Dim pFLPair As ESRI.ArcGIS.Carto.IFeatureLayer2 = Nothing
-        Dim pFLRoute As ESRI.ArcGIS.Carto.IFeatureLayer2 = Nothing
-        Dim pFLRouteEditImage As ESRI.ArcGIS.Carto.IFeatureLayer2 = Nothing
-        Dim pFLSegment As ESRI.ArcGIS.Carto.IFeatureLayer2 = Nothing
         Dim pActiveView As ESRI.ArcGIS.Carto.IActiveView = Nothing
         Dim intLayerIndex As Integer = -1
 
-        Dim pFLPairLimit1Image As ESRI.ArcGIS.Carto.IFeatureLayer2 = Nothing
-        Dim pFLPairLimit2Image As ESRI.ArcGIS.Carto.IFeatureLayer2 = Nothing
-        Dim pFLStreetSignsTop As ESRI.ArcGIS.Carto.IFeatureLayer2 = Nothing
-        Dim pFLStreetSignsBottom As ESRI.ArcGIS.Carto.IFeatureLayer2 = Nothing
         Dim pFLSearchSegment As ESRI.ArcGIS.Carto.IFeatureLayer2 = Nothing
-
-        Dim pFLimage1 As ESRI.ArcGIS.Carto.IFeatureLayer2 = Nothing
-        Dim pFLimage2 As ESRI.ArcGIS.Carto.IFeatureLayer2 = Nothing
 
         Dim pFLDD2 As ESRI.ArcGIS.Carto.IFeatureLayerDefinition2
 
@@ -56,7 +44,6 @@ Partial Public Class frmSearchSegment
 
         'GEOPROCESSING VARIABLES
         Dim pGeoProcessor As ESRI.ArcGIS.Geoprocessing.IGeoProcessor2
-        Dim bolAddOutputsToMap As Boolean
         Dim pGPResult As ESRI.ArcGIS.Geoprocessing.IGeoProcessorResult2
         Dim pOutFC As ESRI.ArcGIS.Geodatabase.IFeatureClass
         Dim pFCursor1 As ESRI.ArcGIS.Geodatabase.IFeatureCursor
@@ -66,8 +53,6 @@ Partial Public Class frmSearchSegment
         Dim pArea1 As ESRI.ArcGIS.Geometry.IArea
         Dim dblXCent1 As Double
         Dim dblYCent1 As Double
-        Dim dblx1 As Double
-        Dim dblY1 As Double
         Dim dblHoriz_Dist As Double
         Dim dblVert_Dist As Double
         Dim pPt As ESRI.ArcGIS.Geometry.IPoint
@@ -256,7 +241,6 @@ Partial Public Class frmSearchSegment
         ' OverwriteOutput lets repeated runs replace in_memory/temprect. AddOutputsToMap is turned
         ' off so the temporary rectangle is not added as a layer.
         pGeoProcessor.OverwriteOutput = True
-        bolAddOutputsToMap = pGeoProcessor.AddOutputsToMap
         pGeoProcessor.AddOutputsToMap = False
         Dim pParameters1 As IVariantArray
         pParameters1 = New ESRI.ArcGIS.esriSystem.VarArray
@@ -287,8 +271,6 @@ Partial Public Class frmSearchSegment
                     pArea1 = pPoly1
                     dblXCent1 = pArea1.Centroid.X
                     dblYCent1 = pArea1.Centroid.Y
-                    dblx1 = pFeat1.Extent.XMax - pFeat1.Extent.XMin
-                    dblY1 = pFeat1.Extent.YMax - pFeat1.Extent.YMin
                     dblHoriz_Dist = CDbl(pFeat1.Value(pFCursor1.FindField("MBG_Length")))
                     dblVert_Dist = CDbl(pFeat1.Value(pFCursor1.FindField("MBG_Width")))
                     orientationvalue = CDbl(pFeat1.Value(pFCursor1.FindField("MBG_Orientation")))
