@@ -1149,9 +1149,6 @@ Partial Public Class NumberBox
         Dim value As Decimal = Nothing
         Dim TextCheck As String = Me.Text
         Dim provider As NumberFormatInfo = GetFormatProvider()
-        Dim DecimalSeparator As String = provider.NumberDecimalSeparator
-        Dim NegativeSign As String = provider.NegativeSign
-        Dim FormatCheck As String = Me.Format
         ' While focused, an empty box always means blank. Once focus has left, only
         ' BlankMode.Accept keeps it blank; otherwise the text goes through the parse below.
         If Me.TextLength = 0 AndAlso (Me.Focused OrElse MyClass.BlankMode = BlankModes.Accept) Then
@@ -1166,32 +1163,16 @@ Partial Public Class NumberBox
             Dim containsPerMilleSymbol As Boolean = Me.Text.Contains(PerMilleSymbol)
             ' A Percentage or PerMille symbol is present.
             If containsPercentageSymbol Or containsPerMilleSymbol Then
-                If containsPerMilleSymbol And FormatCheck.Contains(PerMilleSymbol) Then
-                    Dim splitFmt As String = FormatCheck
-                    Dim chars() As Char = {"#"c, "0"c}
-                    Dim firstChar As Integer = FormatCheck.IndexOfAny(chars)
-                    Dim lastChar As Integer = FormatCheck.LastIndexOfAny(chars)
-                    Dim symIndex As Integer = FormatCheck.IndexOf(PerMilleSymbol)
-                    If symIndex = firstChar - 1 Then
-                        splitFmt = PercentSymbol & "n"
-                    ElseIf symIndex = lastChar + 1 Then
-                        splitFmt = "n" & PercentSymbol
-                    ElseIf symIndex = lastChar + 2 Then
-                        splitFmt = "n " & PercentSymbol
-                    End If
-                End If
                 ' Assume that any parsing error is because of formatting characters.
                 value = _value
             Else
                 ' A Nothing FormatProvider makes Decimal.TryParse use the current culture, the
                 ' same fallback as GetFormatProvider.
-                Dim val As String = TextCheck
                 ' Assume that any parsing error is because of formatting characters.
-                If Not Decimal.TryParse(val, GetNumberStyles(True, True, True), FormatProvider, value) Then
+                If Not Decimal.TryParse(TextCheck, GetNumberStyles(True, True, True), FormatProvider, value) Then
                     ' If parsing fails, the previous Value is kept, so half-typed or formatted
                     ' text does not reset the number.
                     value = _value
-                    TextCheck = val
                 End If
             End If
             ' Format the display value to the number format.
@@ -1228,7 +1209,6 @@ Partial Public Class NumberBox
             MyBase.OnTextChanged(e)
             valueSet = False
         Else
-            Dim SelIndex As Integer = Me.SelectionStart
             ' Set the display text.
             ' A lone negative sign and/or decimal separator is cleared.
             If allowFormattingWhenFocused Then
@@ -1260,11 +1240,6 @@ Partial Public Class NumberBox
                     Me.Text = TextCheck
                 End If
             End If
-            If TextCheck <> Me.Text Then
-                Dim isNotSame As String = TextCheck
-                Dim yes As String = Me.Text
-            End If
-
             MyBase.OnTextChanged(e)
             ' Value follows the parsed number, while NullableValue becomes blank whenever the text
             ' is empty.
