@@ -2133,8 +2133,8 @@ Public Class MyDateTimePicker
             Dim SelText() As Char = Text.ToCharArray()
             ' The last selected index can lie past the end of the text, hence the clamp below and
             ' the padding after blanking.
-            Dim InitialSelectionEnd As Integer = CInt(curloc) + SelectionLength - 1
-            Dim InitialSelectionEndPastString As Integer = CInt(curloc) + SelectionLength - Text.Length
+            Dim InitialSelectionEnd As Integer = curloc + SelectionLength - 1
+            Dim InitialSelectionEndPastString As Integer = curloc + SelectionLength - Text.Length
             Dim initLen As Integer = SelectionLength
 
             Dim CurrentYearPart() As Integer = ue.ReturnPartNos("y"c)
@@ -3047,7 +3047,6 @@ Public Class MyDateTimePicker
                             Exit Sub
                         End If
                         If Me.SelectionStart = 0 Then
-                            Dim PossibleSelectionLength As Integer = SelectionLength
                             e.KeyChar = Chr(0)
                             e.Handled = True
                             Ping()
@@ -3085,10 +3084,10 @@ Public Class MyDateTimePicker
                         Dim Text2Char As Integer
                         ' This works out to Text.Length when the selection runs past the end, and
                         ' to the selection end otherwise.
-                        If CInt(SelectionStart) + SelectionLength > Text.Length Then
-                            Text2Char = (CInt(SelectionStart) + SelectionLength) - ((CInt(SelectionStart) + SelectionLength) - Text.Length)
+                        If SelectionStart + SelectionLength > Text.Length Then
+                            Text2Char = (SelectionStart + SelectionLength) - ((SelectionStart + SelectionLength) - Text.Length)
                         Else
-                            Text2Char = CInt(SelectionStart) + SelectionLength
+                            Text2Char = SelectionStart + SelectionLength
                         End If
                         Dim SelText() As Char = Text.ToCharArray
                         For i As Integer = Text1Char To Text2Char - 1
@@ -3097,7 +3096,7 @@ Public Class MyDateTimePicker
                             End If
                         Next
                         Text = New String(SelText)
-                        Me.SelectionStart = CInt(Text1Char) + 1
+                        Me.SelectionStart = Text1Char + 1
                         SelectionLength = 0
                         e.Handled = True
                         Exit Sub
@@ -3106,36 +3105,36 @@ Public Class MyDateTimePicker
                         ' otherwise the next character becomes a space.
                         e.KeyChar = Chr(0)
                         e.Handled = True
-                        Me.SelectionStart = CInt(Me.SelectionStart) + 1
+                        Me.SelectionStart = Me.SelectionStart + 1
                         Dim TextBoxLeftSelection As Integer = Me.SelectionStart
-                        Dim TextBoxRightSelection As Integer = CInt(Me.SelectionStart) + Me.SelectionLength
+                        Dim TextBoxRightSelection As Integer = Me.SelectionStart + Me.SelectionLength
                         Dim SelText() As Char = Text.ToCharArray
                         If TextBoxLeftSelection = Text.Length Then
-                            Me.SelectionStart = CInt(TextBoxLeftSelection) + 1
+                            Me.SelectionStart = TextBoxLeftSelection + 1
                             SelectionLength = 0
                             e.Handled = True
                             Exit Sub
                         End If
                         If SelectionLength > 0 Then
-                            For i As Integer = CInt(TextBoxLeftSelection) To CInt(TextBoxRightSelection) - 1
+                            For i As Integer = TextBoxLeftSelection To TextBoxRightSelection - 1
                                 If Not ue.GetLocType(i) = ue.m_ueDateSeperator Then ' if in Seperator location then do not delete
                                     SelText(i) = " "c
                                 End If
                             Next
                             Text = New String(SelText)
-                            Me.SelectionStart = CInt(TextBoxLeftSelection) + 1
+                            Me.SelectionStart = TextBoxLeftSelection + 1
                             SelectionLength = 0
                             e.Handled = True
                             Exit Sub
                         Else
-                            If ue.GetLocType(TextBoxLeftSelection) = ue.m_ueDateSeperator And Text.Length > CInt(TextBoxLeftSelection) + 1 Then
-                                Text = Text.Remove(CInt(TextBoxLeftSelection) + 1, 1).Insert(CInt(TextBoxLeftSelection) + 1, Space(1))
-                                Me.SelectionStart = CInt(TextBoxLeftSelection) + 2
+                            If ue.GetLocType(TextBoxLeftSelection) = ue.m_ueDateSeperator And Text.Length > TextBoxLeftSelection + 1 Then
+                                Text = Text.Remove(TextBoxLeftSelection + 1, 1).Insert(TextBoxLeftSelection + 1, Space(1))
+                                Me.SelectionStart = TextBoxLeftSelection + 2
                                 e.Handled = True
                                 Exit Sub
                             ElseIf Not ue.GetLocType(TextBoxLeftSelection) = ue.m_ueDateSeperator And Text.Length > TextBoxLeftSelection Then
                                 Text = Text.Remove(TextBoxLeftSelection, 1).Insert(TextBoxLeftSelection, Space(1))
-                                Me.SelectionStart = CInt(TextBoxLeftSelection) + 1
+                                Me.SelectionStart = TextBoxLeftSelection + 1
                                 e.Handled = True
                                 Exit Sub
                             Else
