@@ -87,3 +87,23 @@ Public Class OutOfRangeConvertedEventArgs
         Maximum = MaximumValue
     End Sub
 End Class
+
+''' <summary>
+''' Carries the pasted text that was rejected, for handlers that want to inspect it.
+''' </summary>
+Public Class InvalidPasteEventArgs
+    Inherits System.EventArgs
+    Private _proposedText As String = ""
+    Public Property ProposedText() As String
+        Get
+            Return _proposedText
+        End Get
+        Set(ByVal value As String)
+            _proposedText = value
+        End Set
+    End Property
+
+    Public Sub New(ByVal invalidPasteText As String)
+        ProposedText = invalidPasteText
+    End Sub
+End Class
