@@ -385,7 +385,7 @@ Partial Public Class frmSearchSegment
                 ' toward the low end. Example: max 10000 and pair 7500 give 2500 ft, while pair
                 ' 7500 and min 2000 give 5500 ft.
                 If m_dLimit1_Multiplier = 1 Then
-                    m_dMaxOffset1 = CDbl(Math.Round(m_dMaxMeasure - CDbl(m_strLimit1_Pair_Measure), 4))
+                    m_dMaxOffset1 = Math.Round(m_dMaxMeasure - CDbl(m_strLimit1_Pair_Measure), 4)
                     lblMaxOffset1.Text = Str(Math.Round(m_dMaxMeasure - CDbl(m_strLimit1_Pair_Measure), 4))
                 Else
                     m_dMaxOffset1 = CDbl(Str(Math.Round(CDbl(m_strLimit1_Pair_Measure) - m_dMinMeasure, 4)))
@@ -407,7 +407,7 @@ Partial Public Class frmSearchSegment
                 End If
 
                 If m_dLimit2_Multiplier = 1 Then
-                    m_dMaxOffset2 = CDbl(Math.Round(m_dMaxMeasure - CDbl(m_strLimit2_Pair_Measure), 4))
+                    m_dMaxOffset2 = Math.Round(m_dMaxMeasure - CDbl(m_strLimit2_Pair_Measure), 4)
                     lblMaxOffset2.Text = Str(Math.Round(m_dMaxMeasure - CDbl(m_strLimit2_Pair_Measure), 4))
                 Else
                     m_dMaxOffset2 = CDbl(Str(Math.Round(CDbl(m_strLimit2_Pair_Measure) - m_dMinMeasure, 4)))
